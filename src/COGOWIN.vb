@@ -7,6 +7,16 @@ Module COGOWIN
     Public PrintFileName As String
     Public Print132Flag As Integer
     '
+    '     START: WITH ARGUMENTS RUN THE BATCH JOB, WITHOUT THEM OPEN THE EDITOR
+    Sub Main(ByVal args() As String)
+        If args.Length > 0 Then
+            mainbatch(args)
+        Else
+            ' The default instance, so that Dialog1's COGOEDIT.Text1 is the window on screen.
+            Application.Run(COGOEDIT)
+        End If
+    End Sub
+    '
     ' these routines let us use the FERMAT notations from the original cogowin program
     '
     '     FORMAT X WITH FMT, RIGHT JUSTIFIED TO THE LENGTH OF FMT

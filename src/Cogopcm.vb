@@ -312,6 +312,7 @@ Module Cogopcm
                         InREC1 = datapath & "cogoauto.txt"
                         ' this option specified IN file for autoplot
                         If autoplotflag = 5 Then FileClose(file4)
+                        file4 = FreeFile()
                         FileOpen(file4, InREC1, OpenMode.Output, OpenAccess.Write)
                     End If
                     autoplotflag = CInt(data(1))
@@ -348,6 +349,8 @@ LOOP2:		' bailed out of loop when finding an END card
         If micro = 1 Then
             PrintLine(file8, " END")
             FileClose(file8)
+            ' MIC opens the .ucm file again only when file8 is 0.
+            file8 = 0
         End If
         ' A nonzero ifirstvmio means file9 was opened.
         If ifirstvmio <> 0 Then FileClose(file9)

@@ -22,7 +22,7 @@ Module cogopc5
         ' While recording, plot commands above 80 are only written to the replay file, and their
         ' first two points widen the extents. Nothing is drawn.
         If comm.autoplotflag >= 0 And comm.idito > 80 Then
-            PrintLine(comm.file4, "%s", comm.inrec)
+            PrintLine(comm.file4, comm.inrec)
             ipoi = comm.data(1)
             autop2(ipoi)
             ipoi = comm.data(2)
