@@ -123,6 +123,8 @@ Module Cogopcm
         ifirstautop2 = 0
         metric = 0
         e2m = 0
+        ' SOUTH lasts to NORTH or the end of its job, not into the next job run in the window.
+        south = 0
         plotno = 0
 
         ' The output is opened first so that a missing input file can still be reported in it.
