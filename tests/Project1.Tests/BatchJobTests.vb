@@ -192,4 +192,21 @@ Public Class BatchJobTests
         Assert.Contains("LB2", Job.Side("cogoplt.hpgl"))
     End Sub
 
+    <Fact>
+    Sub Job20_AsksForMissingFilesWithDialogs()
+        Job.Run("EOJ")
+        Dim infile As String = IO.Path.Combine(Job.Dir, "asked.in")
+        Dim outfile As String = IO.Path.Combine(Job.Dir, "asked.txt")
+        IO.File.WriteAllText(infile, "STR 1 0 0" & vbLf & "STR 2 30 40" & vbLf & "DIS 1 2" & vbLf)
+        Dim names As New Queue(Of String)({infile, outfile})
+        Job.Answering(Sub() mainbatch({}),
+                      Sub(d)
+                          Dim all As New List(Of Windows.Forms.Control)(d.Controls.Cast(Of Windows.Forms.Control))
+                          all.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = names.Dequeue()
+                          all.OfType(Of Windows.Forms.Button).First(Function(b) b.Text = "Open").PerformClick()
+                      End Sub)
+        Assert.Empty(names)
+        Assert.Contains("   Dist=       50.0000", IO.File.ReadAllText(outfile))
+    End Sub
+
 End Class

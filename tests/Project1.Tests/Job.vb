@@ -18,6 +18,29 @@ Module Job
         Return IO.File.ReadAllText(outfile)
     End Function
 
+    ''' <summary>
+    ''' Runs act while a timer hands each modal box that opens to seen, then cancels it unless seen
+    ''' answered it.
+    ''' </summary>
+    Sub Answering(ByVal act As Action, ByVal seen As Action(Of Windows.Forms.Form))
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                   If f.Modal Then
+                                       seen(f)
+                                       If f.DialogResult = Windows.Forms.DialogResult.None Then f.DialogResult = Windows.Forms.DialogResult.Cancel
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            act()
+        Finally
+            t.Stop()
+        End Try
+    End Sub
+
     Function Side(ByVal name As String) As String
         Return IO.File.ReadAllText(IO.Path.Combine(Dir, name))
     End Function

@@ -12,26 +12,6 @@ Public Class WindowTests
         Return f
     End Function
 
-    ''' <summary>Runs act while a timer closes each modal box that opens, after handing it to seen.</summary>
-    Private Shared Sub Answering(ByVal act As Action, ByVal seen As Action(Of Form))
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.Modal Then
-                                       seen(f)
-                                       f.DialogResult = DialogResult.Cancel
-                                       Exit For
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            act()
-        Finally
-            t.Stop()
-        End Try
-    End Sub
-
     <Fact>
     Sub Job21_EditorOpensRunsAndShowsTheReport()
         Job.Run("EOJ")
@@ -65,7 +45,7 @@ Public Class WindowTests
         d.btnReplace.PerformClick()
         Assert.Equal("STR 1 0 0 str STRING STO", f.Text1.Text)
         ' Replace All ignores the whole word and case boxes.
-        Answering(Sub() d.btnReplaceAll.PerformClick(), Sub(m) Return)
+        Job.Answering(Sub() d.btnReplaceAll.PerformClick(), Sub(m) Return)
         Assert.Equal("STO 1 0 0 STO STOING STO", f.Text1.Text)
         d.Close()
     End Sub
@@ -75,7 +55,7 @@ Public Class WindowTests
         Dim f As Project1.COGOEDIT = Editor()
         f.Text1.Text = String.Join(vbLf, Enumerable.Range(1, 120).Select(Function(i) "line " & i))
         Dim pages As Integer = 0
-        Answering(Sub() f.PrintFile(),
+        Job.Answering(Sub() f.PrintFile(),
                   Sub(m)
                       Dim p As PrintPreviewDialog = TryCast(m, PrintPreviewDialog)
                       If p Is Nothing Then Return
