@@ -54,6 +54,14 @@ Module cogopc2
         End Select
     End Sub
 
+    Sub cleer2()
+        ' CLR (and each new job) ends the alignment and the vertical curves with the curve store.
+        naln = 0
+        For i As Integer = 1 To 50
+            vdef(i) = False
+        Next
+    End Sub
+
     Private Function badsign(ByVal sign As Double) As Boolean
         If Math.Abs(sign) = 1 Then Return False
         PrintLine(comm.mout, "   ** ERROR ** Sign not = 1 or -1")

@@ -845,6 +845,7 @@ do30:
         Next i
         ' Curve number 3 only has to pass corec's range check; call 3 clears all 50 curves.
         corec(3, 3)
+        cleer2()
     End Sub
 
     Public Sub storec(ByVal jcurv As Integer)
