@@ -68,7 +68,7 @@ Public Class RuleTests
                                   "PARCEL 12 100 3+50|Owner|Section|Sheet|1 2 P 5 P 6 3 1|EOJ")
         Assert.Contains("   ** ERROR ** Center points 5 and 6 are adjacent", r)
         Assert.Contains("   ** ERROR ** Diff. in radii greater than 0.0005", r)
-        Assert.Contains("   Area=      6426.9908 sq.ft.", r)
+        Assert.Contains("   Area=       6426.9908 sq.ft.", r)
         Assert.Contains("   Area=      10000.0000 sq.ft.", r)
         Assert.Contains("   ** ERROR ** Center points 5 and 6 are adjacent" & vbCrLf & vbCrLf & " EOJ", r)
     End Sub
