@@ -62,6 +62,13 @@ Module cogopc2
         Next
     End Sub
 
+    Private Function noaln() As Boolean
+        If naln > 0 Then Return False
+        PrintLine(comm.mout, "   ** ERROR ** No alignment defined")
+        comm.ierrsw = 1
+        Return True
+    End Function
+
     Private Function badsign(ByVal sign As Double) As Boolean
         If Math.Abs(sign) = 1 Then Return False
         PrintLine(comm.mout, "   ** ERROR ** Sign not = 1 or -1")
@@ -236,11 +243,7 @@ Module cogopc2
         Dim i, npt As Integer
         Dim spt, d, th As Double
 
-        If naln = 0 Then
-            PrintLine(comm.mout, "   ** ERROR ** No alignment defined")
-            comm.ierrsw = 1
-            Return
-        End If
+        If noaln() Then Return
         recalc(alnc(1))
         If comm.ierrsw <> 0 Then Return
         If sta < comc.stapc Then
@@ -314,11 +317,7 @@ Module cogopc2
         Dim i, npt As Integer
         Dim yp, xp, best, bsta, boff, d, az, th, delta, spt As Double
 
-        If naln = 0 Then
-            PrintLine(comm.mout, "   ** ERROR ** No alignment defined")
-            comm.ierrsw = 1
-            Return
-        End If
+        If noaln() Then Return
         recall(ip, yp, xp)
         If comm.ierrsw <> 0 Then Return
         best = 1.0E+30
@@ -358,11 +357,7 @@ Module cogopc2
         Dim n As Integer = comm.data(2)
         Dim i As Integer
 
-        If naln = 0 Then
-            PrintLine(comm.mout, "   ** ERROR ** No alignment defined")
-            comm.ierrsw = 1
-            Return
-        End If
+        If noaln() Then Return
         For i = 1 To naln
             recalc(alnc(i))
             findpt(comc.npc, n, off, comc.ba + HFPI)
@@ -383,8 +378,9 @@ Module cogopc2
         Dim off As Double = convert(comm.data(3))
         Dim sta, sta2, az As Double
 
-        If naln = 0 Or intv <= 0 Then
-            PrintLine(comm.mout, "   ** ERROR ** No alignment defined or interval not positive")
+        If noaln() Then Return
+        If intv <= 0 Then
+            PrintLine(comm.mout, "   ** ERROR ** Interval not positive")
             comm.ierrsw = 1
             Return
         End If

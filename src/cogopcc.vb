@@ -1045,7 +1045,7 @@ do30:
         Exit Sub
 
 badcmd:
-        PrintLine(comm.mout, "   ** ERROR ** Invalid command\n")
+        PrintLine(comm.mout, "   ** ERROR ** Invalid command")
         comm.ierrsw = 1
     End Sub
 
