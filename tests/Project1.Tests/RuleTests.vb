@@ -87,6 +87,16 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Sub Pa2_PlotsADefinedCurveWithItsTangentsAndStations()
+        Dim r As String = Job.Run("STR 2 1100 1000|4 1200 1100|DC 3 2 10+00 100 4 0 7 1 8|SCL 900 900 100 10 10|PA2 3|EOJ")
+        Assert.Contains("      8           1200.0000           1000.0000", r)
+        Dim hpgl As String = Job.Side("cogoplt.hpgl")
+        Assert.Contains(" PU PA1016,2032  PD PA1016,3048  PR1016,0 ", hpgl)
+        Assert.Contains("LB   10+00.00 PA1016,2032  PR1016,1016  PD AA  2032,  2032,  90.0 PU", hpgl)
+        Assert.Contains("LB   11+57.08", hpgl)
+    End Sub
+
+    <Fact>
     Sub Stations_NeedABackPointBeforeTheFirstPC()
         Dim curve As String = "STR 1 1000 1000|2 1100 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|"
         Dim r As String = Job.Run(curve & "ALN 1|CPA 20 9+50|SFC 1 21|CPA 22 9+00|EOJ")
