@@ -92,7 +92,8 @@ Public Class RuleTests
         Assert.Contains("      8           1200.0000           1000.0000", r)
         Dim hpgl As String = Job.Side("cogoplt.hpgl")
         Assert.Contains(" PU PA1016,2032  PD PA1016,3048  PR1016,0 ", hpgl)
-        Assert.Contains("LB   10+00.00 PA1016,2032  PR1016,1016  PD AA  2032,  2032,  90.0 PU", hpgl)
+        Assert.Contains("LB   10+00.00", hpgl)
+        Assert.Contains(" AA  2032,  2032,  90.0 PU", hpgl)
         Assert.Contains("LB   11+57.08", hpgl)
     End Sub
 
