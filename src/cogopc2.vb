@@ -205,7 +205,7 @@ Module cogopc2
         ' ALN c1 c2 ... ck: the first curve keeps its stations, each next one is stationed on from
         ' the previous PT.
         Dim i As Integer
-        Dim npt, nb As Integer
+        Dim npt As Integer
         Dim spt, d, az, l As Double
 
         If comm.idito <> comm.iditox Then naln = 0
