@@ -69,6 +69,14 @@ Module cogopc2
         Return True
     End Function
 
+    Function badradii(ByVal r1 As Double, ByVal r2 As Double) As Boolean
+        ' The same tolerance as segm: both points must lie on one circle.
+        If Math.Abs(r1 - r2) <= 0.0005 Then Return False
+        PrintLine(comm.mout, "   ** ERROR ** Diff. in radii greater than 0.0005")
+        comm.ierrsw = 1
+        Return True
+    End Function
+
     Private Function badsign(ByVal sign As Double) As Boolean
         If Math.Abs(sign) = 1 Then Return False
         PrintLine(comm.mout, "   ** ERROR ** Sign not = 1 or -1")
@@ -169,11 +177,7 @@ Module cogopc2
             distaz(comc.nc, comc.npc, r1, az)
             distaz(comc.nc, comc.npt, r2, az)
             If comm.ierrsw <> 0 Then Return
-            If Math.Abs(r1 - r2) > 0.0005 Then
-                PrintLine(comm.mout, "   ** ERROR ** Diff. in radii greater than 0.0005")
-                comm.ierrsw = 1
-                Return
-            End If
+            If badradii(r1, r2) Then Return
             comc.r = r1
         Else
             comc.r = convert(comm.data(4))
@@ -456,11 +460,7 @@ Module cogopc2
         distaz(ic, ipc, r1, a1)
         distaz(ic, ip, r2, a2)
         If comm.ierrsw <> 0 Then Return
-        If Math.Abs(r1 - r2) > 0.0005 Then
-            PrintLine(comm.mout, "   ** ERROR ** Diff. in radii greater than 0.0005")
-            comm.ierrsw = 1
-            Return
-        End If
+        If badradii(r1, r2) Then Return
         If n < 1 Then
             PrintLine(comm.mout, "   ** ERROR ** Number of parts less than 1")
             comm.ierrsw = 1

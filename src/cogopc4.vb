@@ -168,10 +168,7 @@ lotclosed:
                 distaz(ic, ip, r1, a1)
                 distaz(ic, comm.ipt(k), r2, a2)
                 If comm.ierrsw <> 0 Then GoTo lotserr
-                If Math.Abs(r1 - r2) > 0.0005 Then
-                    PrintLine(comm.mout, "   ** ERROR ** Diff. in radii greater than 0.0005")
-                    GoTo lotserr
-                End If
+                If badradii(r1, r2) Then GoTo lotserr
                 a1 = Math.Abs(a1 - a2)
                 If a1 > PI Then a1 = TWOPI - a1
                 If lines(k - 1) < 0 Then a1 = TWOPI - a1
