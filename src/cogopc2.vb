@@ -208,9 +208,11 @@ Module cogopc2
     Sub align()
         ' ALN c1 c2 ... ck: the first curve keeps its stations, each next one is stationed on from
         ' the previous PT.
+        ' The previous PT and its station carry over to a numeric line that continues the ALN.
+        Static npt As Integer
+        Static spt As Double
         Dim i As Integer
-        Dim npt As Integer
-        Dim spt, d, az, l As Double
+        Dim d, az, l As Double
 
         If comm.idito <> comm.iditox Then naln = 0
         For i = 1 To comm.ndata
@@ -221,12 +223,12 @@ Module cogopc2
                 Return
             End If
             recalc(comm.data(i))
+            If naln > 0 And comm.ierrsw = 0 Then distaz(npt, comc.npc, d, az)
             If comm.ierrsw <> 0 Then
                 naln = 0
                 Return
             End If
             If naln > 0 Then
-                distaz(npt, comc.npc, d, az)
                 l = comc.spt - comc.stapc
                 comc.stapc = spt + d
                 comc.spt = comc.stapc + l
@@ -251,11 +253,6 @@ Module cogopc2
         recalc(alnc(1))
         If comm.ierrsw <> 0 Then Return
         If sta < comc.stapc Then
-            If comc.nb = comc.npc Then
-                PrintLine(comm.mout, "   ** ERROR ** Station before PC of curve " & CStr(alnc(1)) & ", which has no back point")
-                comm.ierrsw = 1
-                Return
-            End If
             az = comc.ba
             findpt(comc.npc, -1, sta - comc.stapc, az)
             Return
@@ -328,9 +325,9 @@ Module cogopc2
         For i = 1 To naln
             recalc(alnc(i))
             If comm.ierrsw <> 0 Then Return
-            If i = 1 And comc.nb <> comc.npc Then
+            If i = 1 Then
                 tanft(comc.npc, comc.stapc, comc.ba, -1.0E+30, 0, yp, xp, best, bsta, boff)
-            ElseIf i > 1 Then
+            Else
                 distaz(npt, comc.npc, d, az)
                 tanft(npt, spt, az, 0, d, yp, xp, best, bsta, boff)
             End If
@@ -685,7 +682,7 @@ Module cogopc2
             Return
         End If
         x = x + vpvi(n) - vlen(n) / 2
-        If vg1(n) > 0 Then
+        If vg2(n) < vg1(n) Then
             PrintLine(comm.mout, "   High point sta=" & plus(x) & "  elev=" & xfmt(vel(n, x, g), 12, 4))
         Else
             PrintLine(comm.mout, "   Low point sta=" & plus(x) & "  elev=" & xfmt(vel(n, x, g), 12, 4))

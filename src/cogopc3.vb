@@ -1066,7 +1066,7 @@ Module cogopc3
         COMS.thr = 3.0 * (delt + 0.0031 * ipow(171.887337 * delt, 3) * 0.00000483)
         temp = 1.0 - (COMS.thr ^ 2) / 10.0 + ipow(COMS.thr, 4) / 216.0 - ipow(COMS.thr, 6) / 9360.0
         COMS.xls = delx / temp
-        COMS.dc = COMS.thr * 200.0 / COMS.xls
+        COMS.dc = COMS.thr * 200.0 / COMS.xls * (180.0 / Math.PI)
 
         If comm.metric = 1 Then COMS.dc = ft2m(COMS.dc)
 
@@ -1080,7 +1080,7 @@ Module cogopc3
 
         If comm.ierrsw <> 0 Then Exit Sub
 
-        PrintLine(comm.mout, "   Spiral " & ifmt(COMS.ncrvs, 4) & " l=" & xfmt(COMS.xls, 14, 4) & "  dc=" & az2prt(COMS.dc, 1))
+        PrintLine(comm.mout, "   Spiral " & ifmt(COMS.ncrvs, 4) & " l=" & xfmt(COMS.xls, 14, 4) & "  dc=" & az2prt(COMS.dc * (Math.PI / 180.0), 1))
 
         PrintLine(comm.mout, "   Long  tan   l=" & xfmt(longp, 14, 4) & "  az=" & az2prt(COMS.azlt, 1))
 

@@ -644,7 +644,7 @@ parcel_eof:
 
     ''' <summary>
     ''' j = 1 continues the opening sentence, so the map ends with a comma. j = 2 follows a finished
-    ''' sentence and ends with a period. j also picks which parcel point the tie is measured from.
+    ''' sentence and ends with a period. j also picks which parcel point the tie from the railroad point runs to.
     ''' </summary>
     Sub parcel_rr2(ByVal j As Integer, ByVal ndecd As Integer)
 
@@ -656,7 +656,7 @@ parcel_eof:
 
         Dim dist As Double, azii As Double
 
-        call distaz(comm.ipt(j), parcel_RR_point, dist, azii)
+        call distaz(parcel_RR_point, comm.ipt(j), dist, azii)
         If (comm.ierrsw <> 0) Then
             Exit Sub
         End If

@@ -74,6 +74,12 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Sub RailroadParcel_TiesThePointOfBeginningFromTheRailroadPoint()
+        Job.Run(Square & "60 900 1000|RR PARCEL 12 100 3+50|60 12+00,Erie Railroad,Map 5|John Smith|Section 1|Sheet 2|1 2 3 4 1|EOJ")
+        Assert.Contains("of Beginning is also located N00", Job.Side("parcel.out"))
+    End Sub
+
+    <Fact>
     Sub Curves_DefinedFromARadiusCheckSignsChordsAndRadii()
         Dim r As String = Job.Run("STR 2 1100 1000|4 1200 1100|8 1300 1000|DC 3 2 10+00 100 4 0 7 1|DC 4 2 10+00 50 4 0 9 1|" &
                                   "DC 5 2 10+00 -1 4 0 8 1|DC 6 2 10+00 100 4 0 9 2|TOF 3 10 150|TOF 9 10 50|EOJ")
@@ -98,17 +104,26 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Sub Stations_NeedABackPointBeforeTheFirstPC()
-        Dim curve As String = "STR 1 1000 1000|2 1100 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|"
-        Dim r As String = Job.Run(curve & "ALN 1|CPA 20 9+50|SFC 1 21|CPA 22 9+00|EOJ")
+    Sub Stations_UseTheBackTangentOfAnyFirstCurveAndAnAlignmentContinuedOnANumericLine()
+        Job.Run("STR 1 1000 1000|2 1100 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|DMP 1 5 1 1 1|EOJ")
+        ' A curve read back from the dump has no back point, but its back-tangent azimuth.
+        Dim r As String = Job.Run(Job.Side("job.dmp") & "|ALN 1|CPA 20 9+50|SFC 20|EOJ")
         Assert.Contains("     20           1050.0000           1000.0000", r)
-        Assert.Contains("   Pt.     1  sta=    9+00.00  offset=        0.0000", r)
-        r = Job.Run(curve & "DMP 1 5 1 1 1|EOJ")
-        r = Job.Run(Job.Side("job.dmp") & "|ALN 1|CPA 20 9+50|CPA 21 10+00|EOJ")
-        Assert.Contains("   ** ERROR ** Station before PC of curve 1, which has no back point", r)
-        Assert.Contains("     21           1100.0000           1000.0000", r)
+        Assert.Contains("   Pt.    20  sta=    9+50.00  offset=        0.0000", r)
+        r = Job.Run("STR 1 900 1000|2 1000 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|STR 11 1100 1300|12 1100 1400|" &
+                    "SC 2 11 12 13 14 57.29577951308232 90 0 0 -1 15|ALN 1|2|CPA 21 14+00|EOJ")
+        Assert.Contains("   Curve   2   PC sta=   14+57.08   PT sta=   16+14.16", r)
+        Assert.Contains("     21           1100.0000           1342.9204", r)
+        Assert.DoesNotContain("ERROR", r)
         r = Job.Run("CPA 20 1|EOJ")
         Assert.Contains("   ** ERROR ** No alignment defined", r)
+    End Sub
+
+    <Fact>
+    Sub Spirals_FromALongChordKeepTheDegreeOfCurveForSS()
+        Dim r As String = Job.Run("STR 1 10000 10000|2 10300 10000|4 10599.6712 10010.4638|S/L 1 2 4 3 0 0 0 1|STR 10 10700 10050|SS 11 10 200 0 0 200 500|EOJ")
+        Assert.Contains("   Spiral    1 l=      300.0000  dc=   4-  0-  0.03", r)
+        Assert.Contains("     11          10597.1959          10010.2058", r)
     End Sub
 
     <Fact>
@@ -125,9 +140,11 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Sub Profiles_FindSagPointsAndTangentElevations()
-        Dim r As String = Job.Run("VS 1 10+00 100 -2 2 400|CD 1|VE 1 7+00 12+50|VS 2 10+00 100 2 3 400|CD 2|VE 3 5+00|VS 51 1 1 1 1 1|EOJ")
+    Sub Profiles_FindCrestAndSagPointsAndTangentElevations()
+        Dim r As String = Job.Run("VS 1 10+00 100 -2 2 400|CD 1|VE 1 7+00 12+50|VS 2 10+00 100 2 3 400|CD 2|VE 3 5+00|VS 51 1 1 1 1 1|" &
+                                  "VS 4 20+00 500 0 -2 400|CD 4|EOJ")
         Assert.Contains("   Low point sta=   10+00.00  elev=    102.0000", r)
+        Assert.Contains("   High point sta=   18+00.00  elev=    500.0000", r)
         Assert.Contains("   Sta     7+00.00  elev=    106.0000  grade=  -2.0000%", r)
         Assert.Contains("   Sta    12+50.00  elev=    105.0000  grade=   2.0000%", r)
         Assert.Contains("   High or low point falls outside the curve", r)
