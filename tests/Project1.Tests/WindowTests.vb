@@ -23,8 +23,12 @@ Public Class WindowTests
         f.Text1.AppendText(vbLf & "DIS 1 2")
         f.RunFile()
         Assert.Contains("   From pt.     1 to pt.     2   Dist=       50.0000", f.Text1.Text)
+        ' Run again with the report on screen runs its job again.
+        f.RunFile()
+        Assert.Contains("   From pt.     1 to pt.     2   Dist=       50.0000", f.Text1.Text)
+        Assert.Contains("edit.txt", f.Text)
+        Assert.True(f.Visible)
         Assert.Contains("DIS 1 2", IO.File.ReadAllText(infile))
-        Assert.True(IO.File.Exists(IO.Path.Combine(Job.Dir, "edit.txt")))
     End Sub
 
     <Fact>
