@@ -48,9 +48,8 @@ Module COGOWIN
     '
     '     REPLACE THE SUFFIX OF A FILE NAME, OR ADD ONE IF THERE IS NONE
     Function Fixfilename(ByRef filename As String, ByRef suffix As String) As String
-        ' Cuts at the first dot, so "job.v2.in" with "out" becomes "job.out". A dot in a folder
-        ' name would also cut there.
-        Dim i As Integer = InStr(filename, ".")
+        ' Cuts at the first dot of the file's own name, so "job.v2.in" with "out" becomes "job.out".
+        Dim i As Integer = InStr(Math.Max(InStrRev(filename, "\"), InStrRev(filename, "/")) + 1, filename, ".")
         If i = 0 Then
             Fixfilename = filename & "." & suffix
         Else

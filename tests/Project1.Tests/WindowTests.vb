@@ -15,7 +15,9 @@ Public Class WindowTests
     <Fact>
     Sub Job21_EditorOpensRunsAndShowsTheReport()
         Job.Run("EOJ")
-        Dim infile As String = IO.Path.Combine(Job.Dir, "edit.in")
+        ' A dot in the folder's name: the report still goes beside the job.
+        Dim folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(Job.Dir, "survey.v2")).FullName
+        Dim infile As String = IO.Path.Combine(folder, "edit.in")
         IO.File.WriteAllText(infile, "STR 1 0 0" & vbLf & "STR 2 30 40" & vbLf)
         Dim f As Project1.COGOEDIT = Editor()
         f.OpenFile(infile)
@@ -29,6 +31,8 @@ Public Class WindowTests
         Assert.Contains("edit.txt", f.Text)
         Assert.True(f.Visible)
         Assert.Contains("DIS 1 2", IO.File.ReadAllText(infile))
+        Assert.Contains("Dist=       50.0000", IO.File.ReadAllText(IO.Path.Combine(folder, "edit.txt")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(Job.Dir, "survey.txt")))
     End Sub
 
     <Fact>
