@@ -335,6 +335,8 @@ Module Cogopcm
 LOOP1:
         Loop
 LOOP2:		' bailed out of loop when finding an END card
+        ' The loop counts a record's error when it reads the next one, so the last is counted here.
+        If ierrsw = 1 Then nerrors = nerrors + 1
         '
         ' take care of the file cleanup chores, plots, autoplot and other closings
         '

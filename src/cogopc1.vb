@@ -451,7 +451,7 @@ lblarea3:
             autop1("PLT", ip3, ip5, ip4)
         Else
             autop1("PLT", ip1, ip5, 0)
-            autop1("PLT", ip2, ip5, 0)
+            autop1("PLT", ip3, ip5, 0)
         End If
     End Sub
     Sub inver()
@@ -710,7 +710,10 @@ lblarea3:
 
         PrintLine(Comm.mout, "   Angle =" + az2prt(theta, 1) + "       tangent length =" + xfmt(tl, 16, 4))
 
-        If Comm.idito = 29 Then Exit Sub      ' Segment area only, exit.
+        If Comm.idito = 29 Then      ' Segment area only, exit.
+            If i = 1 Then Comm.ierrsw = 1
+            Exit Sub
+        End If
 
         '    ..........Calculate area by segments of circle.
         If Comm.idito = 31 Then

@@ -503,6 +503,8 @@ Module cogopc3
         ' radii is the degree of curve per unit length in radians, so ln and tht0 are the two
         ' spiral angles. Example: DC 4 and xl1 300 give 300*4/200 = 6 degrees, or 0.1047 rad.
         radii = COMS.dc / 200.0 * (Math.PI / 180.0)
+        ' In metric mode it is divided by ft2m(1), as simsp does.
+        If comm.metric = 1 Then radii = radii / ft2m(1)
         ln = xl1 * radii
         tht0 = xl2 * radii
 

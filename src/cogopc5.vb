@@ -120,11 +120,11 @@ Module cogopc5
         End If
         If x < COM5.yminp Then GoTo eub
         j = Len(ss)
-        ' Estimates the far end of the text from its length. The label is rejected unless both
-        ' ends are on the page.
-        xk = j * rht / COM5.xscale
-        xj = x + xk * Math.Sin(pang)
-        yj = y + xk * Math.Cos(pang)
+        ' Estimates the far end of the text from its length on the page. pang is in degrees. The
+        ' label is rejected unless both ends are on the page.
+        xk = j * rht
+        xj = x + xk * Math.Sin(pang * (Math.PI / 180))
+        yj = y + xk * Math.Cos(pang * (Math.PI / 180))
         If xj < COM5.yminp Or xj > COM5.ymaxp Then GoTo eub
         If yj < COM5.xminp Or yj > COM5.xmaxp Then GoTo eub
         symbol(y, x, rht, ss, 0, pang, j)
@@ -637,7 +637,7 @@ bad_scale:
         rlen = Math.Sqrt(xpos * xpos + ypos * ypos)
         ' Only whole dash-and-gap pairs are drawn. The final draw always finishes the line at (x,
         ' y).
-        nseg = rlen / (dashl + gapl)
+        nseg = Fix(rlen / (dashl + gapl))
         If nseg = 0 Then GoTo enddash
         dashx = dashl * xpos / rlen
         dashy = dashl * ypos / rlen
@@ -798,6 +798,9 @@ sub21:
         End If
         ' -381 is the signal to scale the plot to the extents gathered so far, not a point number.
         If ipoint = -381 Then
+            ' With nothing recorded the extents are still at their start values, and there is
+            ' nothing to scale.
+            If xmaxap = -1.0E+30 Then Return
             ascale(yminap, ymaxap, xminap, xmaxap)
             Return
         End If

@@ -179,7 +179,7 @@ parcel10:
             Do
                 khi = khi + 1
                 If st.ipthi(khi) = comm.ipt(1) Then kfile = st.iptrhi(khi)
-            Loop While st.ipthi(khi) <> comm.ipt(1) Or khi >= 10000
+            Loop While st.ipthi(khi) <> comm.ipt(1) And khi < 10000
         End If
 
         ystr = st.ystore(kfile).ToString("F2") + ","
@@ -492,9 +492,9 @@ parcel_end:
         Dim parcel_list() As String = split2(comm.inrec)
         Dim parcel_n As Integer = UBound(parcel_list)
 
-        ' parcel_n is the last index, so at least 4 words are needed, or 5 when the first word is
-        ' RR. And binds tighter than Or.
-        If (parcel_n < 3 Or parcel_n < 4 And UCase(parcel_list(0)) = "RR") Then
+        ' parcel_n is the last index, so at least 4 words are needed, or 5 when the first two words
+        ' are RR PARCEL. AndAlso binds tighter than OrElse.
+        If (parcel_n < 3 OrElse parcel_n < 4 AndAlso UCase(parcel_list(0)) = "RR" AndAlso UCase(parcel_list(1)) = "PARCEL") Then
             parcel_error("Invalid Parcel Command")
             Exit Sub
         End If

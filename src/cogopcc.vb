@@ -269,10 +269,10 @@ Module cogopcc
         ' azimuth (angle is in radians).
 
         While ang < 0
-            ang += 360.0
+            ang += 2 * PI
         End While
-        While ang > 360
-            ang -= 360.0
+        While ang > 2 * PI
+            ang -= 2 * PI
         End While
 
         ' Quadrants are 1 NE, 2 SE, 3 SW, 4 NW. Example: S 30 E (quadrant 2) gives PI minus 30
@@ -610,13 +610,15 @@ do30:
                         ' computes the angle at point 2 from point 1 to point 3
                     End If
                     If comm.ierrsw <> 0 Then Return
-                    comm.ndata += 1
                     ' Two inputs become three outputs, so everything from i+1 moves up one slot,
-                    ' flags included.
-                    For j = comm.ndata To i + 1 Step -1
-                        comm.data(j) = comm.data(j - 1)
-                        comm.lim(j) = comm.lim(j - 1)
-                    Next j
+                    ' flags included. Three points already fill the three slots.
+                    If i5 = 2 Then
+                        comm.ndata += 1
+                        For j = comm.ndata To i + 1 Step -1
+                            comm.data(j) = comm.data(j - 1)
+                            comm.lim(j) = comm.lim(j - 1)
+                        Next j
+                    End If
                     ' shifts data() and lim() up by one from position i+1
                     If comm.lim(i) < 0 Then azim1 = -azim1
                     ' A negative flag negates the azimuth, and degre2 wraps it into 0 to 360,

@@ -208,7 +208,7 @@ Module cogopch
         work = "LB" + lable + Chr(3)     ' chr(3) is end of text
         buff(work, IASIS)
 
-        lenth = n * symht                    ' lenth is char. lable length in cm
+        lenth = n * height                   ' lenth is the label length in inches, as xcurr is
         xcurr = xcurr + lenth * cosine       ' so code would run in either scale
         ycurr = ycurr + lenth * sinea
 
@@ -284,8 +284,9 @@ Module cogopch
         ixx = iunits(xctr)
         iyy = iunits(yctr)
 
+        ' The raw PD bypasses lastpen, so the PU here lifts the pen, as in arc2.
         work = " AA" + ifmt(ixx, 6) + "," + ifmt(iyy, 6) + "," + _
-            xfmt(delta, 6, 1)
+            xfmt(delta, 6, 1) + " PU"
         buff(work, IASIS)
 
         ' The pen is left at the arc end, so the tracked position is set there and re-sent as an
@@ -332,9 +333,9 @@ Module cogopch
     Public Function iunits(ByVal x As Double) As Integer
         Dim work As Double
 
-        ' Plotter units are 1016 per inch. For example, 1.0 gives 1016.5, which CInt rounds to the
-        ' even 1016. Values beyond about 2.1 million units overflow Integer.
-        work = x * 1016.0 + 0.5
+        ' Plotter units are 1016 per inch, and CInt rounds to the nearest one. Values beyond about
+        ' 2.1 million units overflow Integer.
+        work = x * 1016.0
         iunits = CInt(work)
         Exit Function
     End Function

@@ -97,6 +97,9 @@ Public Class Dialog1
         End If
         If whereat > -1 Then
             COGOEDIT.Text1.SelectedText = TextBox2.Text
+            ' The match is gone, so the next find starts at the caret, even where an empty
+            ' replacement left it at the old match start.
+            whereat = -1
         End If
 
 

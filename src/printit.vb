@@ -18,6 +18,15 @@ Friend Module printit
     End Sub
 
     ''' <summary>
+    ''' A print or preview that stopped before its last page left the file open part way: the next
+    ''' one starts from the top.
+    ''' </summary>
+    Private Sub my_printdocument_beginprint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles my_printdocument.BeginPrint
+        If numlines <> 0 Then FileClose(cq)
+        numlines = 0
+    End Sub
+
+    ''' <summary>
     ''' Runs once per page. The file stays open between calls, and numlines = 0 marks the first page
     ''' of a run.
     ''' </summary>

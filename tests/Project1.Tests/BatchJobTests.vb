@@ -141,6 +141,10 @@ Public Class BatchJobTests
         Assert.Contains("   Tangent T=      410.7325  L=      800.0000", r)
         Assert.Contains("   From pt.     2 to pt.   107 dist=      621.7561", r)
         Assert.Contains("    az=  40-  0-  0.00", r)
+        ' In metric the fitted spirals close on the same tangent too.
+        r = Job.Run("MET|STR 1 0 0|2 1000 0|FA 100 1 2 4 200 200 40 0 0 1|IAZ 1 101|IAZ 2 107|EOJ")
+        Assert.Contains("   Pt.     1 to pt.   101 dist=      739.8803    az=   0-  0-  0.00", r)
+        Assert.Contains("   Pt.     2 to pt.   107 dist=      260.1197    az=  40-  0-  0.00", r)
     End Sub
 
     <Fact>
@@ -186,10 +190,14 @@ Public Class BatchJobTests
 
     <Fact>
     Sub Job19_AutoplotRecordsAndReplays()
-        Dim r As String = Job.Run("APL 1|STR 1 1000 1000|2 1000 1100|LAZ 1 3 100 0 0 0|PLT 1 2 3|EOJ")
+        Dim r As String = Job.Run("APL 1|STR 1 1000 1000|2 1000 1100|LAZ 1 3 100 0 0 0|PLT 1 2 3|AIN 16 1 45 0 0 2 0 0 0|EOJ")
         Assert.Contains("   Plot point     2    y=    2.50 in      x=    5.00 in", r)
         Assert.Contains("PLT       1      3" & vbCrLf & "PLT 1 2 3", Job.Side("cogoauto.txt"))
+        ' An intersection records both of its lines.
+        Assert.Contains("PLT       1     16" & vbCrLf & "PLT       2     16", Job.Side("cogoauto.txt"))
         Assert.Contains("LB2", Job.Side("cogoplt.hpgl"))
+        ' Nothing recorded: nothing is plotted, and the job still ends.
+        Assert.Contains("         Number of errors = 0", Job.Run("APL 1|EOJ"))
     End Sub
 
     <Fact>

@@ -18,13 +18,17 @@ Public Class RuleTests
     <Fact>
     Sub Decode_ReadsBearingsSignsAndRejectsBadNumbers()
         Dim r As String = Job.Run("STR 1 1000 1000|LBR 1 2 100 N 30 0 0 W|LBR 1 3 100 S 30 0 0 E|LAZ 1 4 100 -0 30 0|" &
-                                  "LAZ 1 5 100 1.2.3 0 0|LBR 1 6 100 N 30 0 0 N|LAZ 1 7 D 1 2 -A 1 2|EOJ")
+                                  "LAZ 1 5 100 1.2.3 0 0|LBR 1 6 100 N 30 0 0 N|LAZ 1 7 D 1 2 -A 1 2|LBR 1 8 100 N -0 30 0 E|" &
+                                  "STR 12 1100 1000|13 1000 1100|AIN 14 12 G 12 1 13 13 0 0 0|EOJ")
         Assert.Contains("      2           1086.6025            950.0000", r)
         Assert.Contains("      3            913.3975           1050.0000", r)
         Assert.Contains("      4           1099.9962            999.1273", r)
         Assert.Contains(" ** ERROR ** Invalid number or character", r)
         Assert.Contains(" ** ERROR ** Invalid bearing", r)
         Assert.Contains("      7           1086.6025           1050.0000", r)
+        Assert.Contains("      8           1099.9962            999.1273", r)
+        ' G turns three point numbers into the three values of an angle, and the rest stays in place.
+        Assert.Contains("     14           1100.0000           1100.0000", r)
         Assert.DoesNotContain("      5  ", r)
         Assert.DoesNotContain("      6  ", r)
     End Sub
@@ -170,10 +174,15 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Sub Plots_NeedAScaleAndArcTriples()
-        Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|PLT 1 2|SCL 900 900 100 10 10|PLA 1 2|EOJ")
+    Sub Plots_NeedAScaleArcTriplesAndLabelsOnThePage()
+        Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|PLT 1 2|SCL 900 900 100 10 10|PLA 1 2|STR 3 1000 1750|4 1000 950|" &
+                                  "LAB 3 0.1 1 90 0 0|THIRTY CHARACTERS OF LABEL TXT|LAB 4 0.1 1 0 0 0|TWENTY-SIX CHARACTERS LONG|EOJ")
         Assert.Contains("   ** ERROR ** Plot not initialized by SCALE command", r)
         Assert.Contains("   ** ERROR ** Number of points must be a multiple of 3", r)
+        ' 3 inches of text from 8.5 in runs off the page; 2.6 inches up from the left edge does not.
+        Assert.Contains(" THIRTY CHARACTERS OF LABEL TXT" & vbCrLf & "   Plot point     3    y=    1.00 in      x=    8.50 in" & vbCrLf &
+                        "   ** ERROR ** Part or all of the label is off the page", r)
+        Assert.Contains("LBTWENTY-SIX CHARACTERS LONG", Job.Side("cogoplt.hpgl"))
     End Sub
 
 End Class

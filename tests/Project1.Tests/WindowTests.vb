@@ -55,6 +55,17 @@ Public Class WindowTests
         ' Replace All ignores the whole word and case boxes.
         Job.Answering(Sub() d.btnReplaceAll.PerformClick(), Sub(m) Return)
         Assert.Equal("STO 1 0 0 STO STOING STO", f.Text1.Text)
+        ' An empty replacement leaves the caret at the old match start, where the next match begins.
+        f.Text1.Text = "aaX"
+        d.TextBox1.Text = "a"
+        d.TextBox2.Text = ""
+        d.CheckBox1.Checked = False
+        f.Text1.SelectionStart = 0
+        Job.Answering(Sub()
+                          d.btnReplace.PerformClick()
+                          d.btnReplace.PerformClick()
+                      End Sub, Sub(m) Return)
+        Assert.Equal("X", f.Text1.Text)
         d.Close()
     End Sub
 
