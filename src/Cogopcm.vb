@@ -147,7 +147,7 @@ Module Cogopcm
         '
         ' start adding the standard things to the top of the output file....
         '
-        PrintLine(mout, " COGOWIN4 " & 20111011 & "  Sample State Highway Agency")
+        PrintLine(mout, " COGOWIN4 " & IWHEN & "  Sample State Highway Agency")
         PrintLine(mout, "  Date: " & DateString & "   Time: " & TimeString & "  " & printfilename)
         PrintLine(mout, "")
         '

@@ -185,20 +185,20 @@ Module cogopc1
 lblSkip:
         Dim dist3 As Double = Math.Sqrt(az * az - dist1 * dist1)
         '1.  Find the foot of the perpendicular, iva
-        Dim iva As Integer = -2
+        Dim iva As Integer = IWK2
         findpt(ip, iva, dist1, az2)
 
         '2.  Find point on arc, with distance dist3 from iva :
         az2 = az2 - pi / 2
         ' The store calls below read work slots 2 and 3 for ivd and ive, so these numbers must
         ' stay -2 and -3.
-        Dim ivd As Integer = -2
+        Dim ivd As Integer = IWK2
         findpt(iva, ivd, dist3, az2)
 
         '3.  Find point on opposite side of arc from ivd
         Dim dist4 As Double = 2 * dist3
         az2 = az2 + pi
-        Dim ive As Integer = -3
+        Dim ive As Integer = IWK3
         findpt(ivd, ive, dist4, az2)
         If imin = 0 Then
             PrintLine(Comm.mout, "   ** ERROR ** M = 0")
@@ -246,7 +246,7 @@ lblError:
 
         ' A command code different from Comm.iditox drops any unfinished traversal.
         If Comm.idito <> Comm.iditox Then iarean = 0
-        For j = 1 To 30
+        For j = 1 To MDAT
             Comm.ipt(j) = Comm.data(j)
         Next
 
@@ -406,9 +406,9 @@ lblarea3:
 
             ' The 10-unit length only fixes a second point on each line. Scratch numbers -1 and -2
             ' keep these points apart.
-            ip2 = -1
+            ip2 = IWK1
             findpt(ip1, ip2, 10.0#, u1)
-            ip4 = -2
+            ip4 = IWK2
             findpt(ip3, ip4, 10.0#, u2)
             If Comm.ierrsw <> 0 Then
                 Exit Sub

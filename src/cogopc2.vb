@@ -188,8 +188,8 @@ Module cogopc2
                 comm.ierrsw = 1
                 Return
             End If
-            findpt(comc.npc, -1, chord / 2, az)
-            findpt(-1, comc.nc, Math.Sqrt(comc.r * comc.r - chord * chord / 4), az + comc.xsign * HFPI)
+            findpt(comc.npc, IWK1, chord / 2, az)
+            findpt(IWK1, comc.nc, Math.Sqrt(comc.r * comc.r - chord * chord / 4), az + comc.xsign * HFPI)
             If comm.ierrsw <> 0 Then Return
             printp(comc.nc)
         End If
@@ -254,7 +254,7 @@ Module cogopc2
         If comm.ierrsw <> 0 Then Return
         If sta < comc.stapc Then
             az = comc.ba
-            findpt(comc.npc, -1, sta - comc.stapc, az)
+            findpt(comc.npc, IWK1, sta - comc.stapc, az)
             Return
         End If
         For i = 1 To naln
@@ -262,20 +262,20 @@ Module cogopc2
             If comm.ierrsw <> 0 Then Return
             If sta < comc.stapc Then
                 distaz(npt, comc.npc, d, az)
-                findpt(npt, -1, sta - spt, az)
+                findpt(npt, IWK1, sta - spt, az)
                 Return
             End If
             If sta <= comc.spt Then
                 th = (sta - comc.stapc) / comc.r
                 az = dmod(comc.ba + comc.xsign * th, TWOPI)
-                findpt(comc.nc, -1, comc.r, comc.apc + comc.xsign * th)
+                findpt(comc.nc, IWK1, comc.r, comc.apc + comc.xsign * th)
                 Return
             End If
             npt = comc.npt
             spt = comc.spt
         Next
         az = comc.aa
-        findpt(comc.npt, -1, sta - comc.spt, az)
+        findpt(comc.npt, IWK1, sta - comc.spt, az)
     End Sub
 
     Sub coord()
@@ -288,7 +288,7 @@ Module cogopc2
         If comm.idito = 37 Then off = convert(comm.data(3))
         alnpt(sta, az)
         If comm.ierrsw <> 0 Then Return
-        findpt(-1, inew, off, az + HFPI)
+        findpt(IWK1, inew, off, az + HFPI)
         If comm.ierrsw <> 0 Then Return
         printp(inew)
         PrintLine(comm.mout, "   Sta " & plus(sta) & "  offset=" & xfmt(off, 14, 4) & "  az=" & az2prt(az, 1))
@@ -308,7 +308,7 @@ Module cogopc2
         along = Math.Min(Math.Max(along, lo), hi)
         bsta = sta + along
         boff = off
-        findpt(ip, -2, along, az)
+        findpt(ip, IWK2, along, az)
     End Sub
 
     Sub stafc()
@@ -338,7 +338,7 @@ Module cogopc2
                 best = Math.Abs(comc.r - d)
                 bsta = comc.stapc + comc.r * th
                 boff = comc.xsign * (comc.r - d)
-                findpt(comc.nc, -2, comc.r, az)
+                findpt(comc.nc, IWK2, comc.r, az)
             End If
             npt = comc.npt
             spt = comc.spt
@@ -347,7 +347,7 @@ Module cogopc2
         If comm.ierrsw <> 0 Then Return
         PrintLine(comm.mout, "   Pt. " & ifmt(ip, 5) & "  sta=" & plus(bsta) & "  offset=" & xfmt(boff, 14, 4))
         If inew = 0 Then Return
-        recall(-2, yp, xp)
+        recall(IWK2, yp, xp)
         store(inew, yp, xp)
         If comm.ierrsw = 0 Then printp(inew)
     End Sub
@@ -391,7 +391,7 @@ Module cogopc2
         sta = Math.Ceiling(comc.stapc / intv - 0.000000001) * intv
         Do While sta <= sta2 + 0.000000001
             alnpt(sta, az)
-            findpt(-1, n, off, az + HFPI)
+            findpt(IWK1, n, off, az + HFPI)
             If comm.ierrsw <> 0 Then Return
             print2(n, "sta " & plus(sta))
             n = n + 1
@@ -413,8 +413,8 @@ Module cogopc2
             Return
         End If
         y = comc.r - Math.Sqrt(comc.r * comc.r - x * x)
-        findpt(comc.npc, -1, x, comc.ba)
-        findpt(-1, inew, y, comc.ba + comc.xsign * HFPI)
+        findpt(comc.npc, IWK1, x, comc.ba)
+        findpt(IWK1, inew, y, comc.ba + comc.xsign * HFPI)
         If comm.ierrsw <> 0 Then Return
         printp(inew)
         PrintLine(comm.mout, "   x=" & xfmt(x, 14, 4) & "  y=" & xfmt(y, 14, 4))
@@ -588,9 +588,9 @@ Module cogopc2
         For i = 1 To nleg
             tot = tot + dl(i)
         Next
-        store(-1, 0, 0)
-        store(-2, ey, ex)
-        distaz(-1, -2, emis, emaz)
+        store(IWK1, 0, 0)
+        store(IWK2, ey, ex)
+        distaz(IWK1, IWK2, emis, emaz)
         PrintLine(comm.mout, "   Misclosure dist=" & xfmt(emis, 14, 4) & "  az=" & az2prt(emaz, 1) & "  length=" & xfmt(tot, 14, 4))
         If emis > 0 Then PrintLine(comm.mout, "   Precision 1:" & CStr(CLng(tot / emis)))
         ' Compass rule: each point moves against the misclosure in proportion to the distance run.

@@ -210,7 +210,7 @@ Module cogopc3
         az1 = sintht / 216.0
         d1 = r3 / 9360.0
 
-        narc = -3
+        narc = IWK3
         ' Point -3 holds the spiral point in local axes. distaz from the origin at -1 turns it
         ' into a chord length and direction.
         comm.ywk(3) = -arc * tht0 * (1.0 / 3.0 - r2 + r4)
@@ -218,7 +218,7 @@ Module cogopc3
 
         'Define spiral P.O.T. as point 1
 
-        ntemp = -1
+        ntemp = IWK1
         comm.xwk(1) = 0.0
         comm.ywk(1) = 0.0
         distaz(ntemp, narc, x1, y1)
@@ -348,11 +348,11 @@ Module cogopc3
             az1 = sintht / 216.0
             d2 = r3 / 9360.0
 
-            nlast = -3
+            nlast = IWK3
             comm.ywk(3) = -temp * tht0 * (1.0 / 3.0 - r2 + r4)
             comm.xwk(3) = temp * (1.0 - sintht * (0.1 - az1 + d2))
 
-            nold = -1
+            nold = IWK1
             comm.xwk(1) = 0.0
             comm.ywk(1) = 0.0
             ntemp = nold
@@ -417,7 +417,7 @@ Module cogopc3
         If comm.ierrsw <> 0 Then Exit Sub
 
         dchk = d1
-        nold = -1
+        nold = IWK1
         ' The first result goes into work slot -1 with its coordinates crossed. The store below
         ' crosses them back, so if it wins, namec gets exactly the saved point.
         comm.xwk(1) = dtest
@@ -636,7 +636,7 @@ Module cogopc3
         trkr = trkr + Math.PI / 2.0 * COMS.sgnsp
 
         np1 = COMS.ncrvs + 3
-        np2 = -1
+        np2 = IWK1
         dist = v
         ' Slot -1 gets the point one radius from the first spiral's SC (COMS.ncrvs+3) along that
         ' radial.
@@ -725,8 +725,8 @@ Module cogopc3
         ' the line, and iposit marks that the search has since moved off it.
         iflag = 0
         iposit = 0
-        idone = -2
-        iprint = -1
+        idone = IWK2
+        iprint = IWK1
         np3 = nc
         ik = COMS.nsc
 100:    ntemp = npi
@@ -762,7 +762,7 @@ Module cogopc3
         z1 = r1 / 216.0
         d1 = r3 / 9360.0
 
-        nlast = -3
+        nlast = IWK3
         comm.ywk(3) = -tht0 * bang * (1.0 / 3.0 - r2 + r4)
         comm.xwk(3) = tht0 * (1.0 - r1 * (0.1 - z1 + d1))
 
@@ -1051,7 +1051,7 @@ Module cogopc3
 
         az2r = delt + Math.PI / 2.0
         azz = x2
-        kb = -1
+        kb = IWK1
         ip1 = COMS.nts
         ' Slot -1 is the chord end set out at delt + pi/2 from the TS. Its absolute coordinate
         ' differences from the TS are the offsets along and across the tangent.
@@ -1140,7 +1140,7 @@ Module cogopc3
         End If
 
         iflag = 0
-        ip1 = -2
+        ip1 = IWK2
         icnt = 0
         namec = CInt(comm.data(1))
         npi = CInt(comm.data(2))
@@ -1192,11 +1192,11 @@ Module cogopc3
         z1 = tan1 / 216.0
         d1 = r3 / 9360.0
 
-        nlast = -3
+        nlast = IWK3
         comm.ywk(3) = -tdif * bang * (1.0 / 3.0 - r2 + r4)
         comm.xwk(3) = tdif * (1.0 - tan1 * (0.1 - z1 + d1))
 
-        nold = -1
+        nold = IWK1
         comm.xwk(1) = 0.0
         comm.ywk(1) = 0.0
         ntemp = nold
@@ -1339,7 +1339,7 @@ Module cogopc3
         a3 = comm.data(5)
         xls2 = convert(comm.data(6))
         rad2 = convert(comm.data(7))
-        npi = -1
+        npi = IWK1
 
         r1 = 100.0 / COMS.dc * (180.0 / Math.PI)
 
@@ -1380,7 +1380,7 @@ Module cogopc3
         a11 = 1.0 / (2.0 * r1 * COMS.xls)
         a13 = 1.0 / (2.0 * rad2 * xls2)
         ip1 = COMS.nts
-        ip2 = -1
+        ip2 = IWK1
         distaz(ip1, ip2, dist, az)
         If comm.ierrsw <> 0 Then Exit Sub
 

@@ -110,8 +110,8 @@ Module cogopc4
             comm.ierrsw = 1
             Return
         End If
-        findpt(ip1, -1, chord / 2, az)
-        findpt(-1, inew, Math.Sqrt(r * r - chord * chord / 4), az + Math.Sign(r) * HFPI)
+        findpt(ip1, IWK1, chord / 2, az)
+        findpt(IWK1, inew, Math.Sqrt(r * r - chord * chord / 4), az + Math.Sign(r) * HFPI)
         If comm.ierrsw <> 0 Then Return
         printp(inew)
     End Sub

@@ -149,7 +149,7 @@ eub:
         ht = 0
         darc = 0
         reado = 0
-        For i = 1 To 30
+        For i = 1 To MDAT
             ipt = comm.data(i)
             If ipt = 0 Then
                 Return
@@ -178,20 +178,20 @@ eub:
             ' Station ticks are eleven letter heights long and point away from the curve centre.
             reado = darc * 11
             anga = comc.apc + Math.PI
-            findpt(comc.npc, -1, reado, anga)
+            findpt(comc.npc, IWK1, reado, anga)
             plot2(comc.npc, 3, 0, 0, 0)
-            plot2(-1, 2, 0, 0, 0)
+            plot2(IWK1, 2, 0, 0, 0)
             If COM5.onpageflag <> 2 Then GoTo sub1
-            findpt(comc.npc, -1, 0.5 * darc, anga - Math.PI / 2)
-            pcoord(-1, y, x)
+            findpt(comc.npc, IWK1, 0.5 * darc, anga - Math.PI / 2)
+            pcoord(IWK1, y, x)
             If y < COM5.yminp Then GoTo sub1
             sta = plus(comc.stapc)
             angp = pangle(anga)
             If angp > 90 And angp <= 270 Then
                 angp = dmod(angp + 180, 360)
-                findpt(comc.npc, -2, darc * 11, anga)
-                findpt(-2, -1, 0.5 * darc, anga + Math.PI / 2)
-                pcoord(-1, y, x)
+                findpt(comc.npc, IWK2, darc * 11, anga)
+                findpt(IWK2, IWK1, 0.5 * darc, anga + Math.PI / 2)
+                pcoord(IWK1, y, x)
             End If
             symbol(x, y, ht, sta, 0, angp, 12)
 sub1:
@@ -200,20 +200,20 @@ sub1:
             If COM5.onpageflag <> 2 Then GoTo sub2
             If ht < 0.05 Then GoTo sub2
             anga = comc.apt + Math.PI
-            findpt(comc.npt, -1, reado, anga)
+            findpt(comc.npt, IWK1, reado, anga)
             plot2(comc.npt, 3, 0, 0, 0)
-            plot2(-1, 2, 0, 0, 0)
+            plot2(IWK1, 2, 0, 0, 0)
             If COM5.onpageflag <> 2 Then GoTo sub2
-            findpt(comc.npt, -1, 0.5 * darc, anga - Math.PI / 2)
-            pcoord(-1, y, x)
+            findpt(comc.npt, IWK1, 0.5 * darc, anga - Math.PI / 2)
+            pcoord(IWK1, y, x)
             If y < COM5.yminp Then GoTo sub2
             sta = plus(comc.spt)
             angp = pangle(anga)
             If angp > 90 And angp <= 270 Then
                 angp = dmod(angp + 180, 360)
-                findpt(comc.npt, -2, 11 * darc, anga)
-                findpt(-2, -1, 0.5 * darc, anga + Math.PI / 2)
-                pcoord(-1, y, x)
+                findpt(comc.npt, IWK2, 11 * darc, anga)
+                findpt(IWK2, IWK1, 0.5 * darc, anga + Math.PI / 2)
+                pcoord(IWK1, y, x)
             End If
             symbol(x, y, ht, sta, 0, angp, 12)
 sub2:
@@ -266,7 +266,7 @@ sub2:
         comm.xwk(3) = COM5.xorig
         comm.ywk(3) = COM5.yorig
         Dim dst, daz, adif As Double
-        distaz(-3, ipoint, dst, daz)
+        distaz(IWK3, ipoint, dst, daz)
         If comm.ierrsw <> 0 Then
             Return
         End If
@@ -422,7 +422,7 @@ loop1:
         ' characters sits centred.
         rread = dist * 0.5 - height * 5
 
-        findpt(irecu, -1, rread, direc)
+        findpt(irecu, IWK1, rread, direc)
         Dim anga As Double
         If l >= 1 And l <= 2 Then
             anga = direc + Math.PI / 2
@@ -433,8 +433,8 @@ loop1:
             If l = 1 Then
                 rread = height * 0.3333
             End If
-            findpt(-1, -2, rread, anga)
-            pcoord(-2, ry, rx)
+            findpt(IWK1, IWK2, rread, anga)
+            pcoord(IWK2, ry, rx)
             If ry < COM5.yminp Then GoTo skpgrid
             number(rx, ry, fact, dist, angp, 2 + comm.metric)
         End If
@@ -447,8 +447,8 @@ loop1:
         If lage = 1 Then
             rread = height * (0.3333 + szero)
         End If
-        findpt(-1, -2, rread, anga)
-        pcoord(-2, ry, rx)
+        findpt(IWK1, IWK2, rread, anga)
+        pcoord(IWK2, ry, rx)
         If ry < COM5.yminp Then GoTo skpgrid
         symbol(rx, ry, fact, pbear(ang), 0, angp, 13)
 skpgrid:
@@ -457,7 +457,7 @@ skpgrid:
         ie1 += 1
         If idec Or iunits Then
             recall(is1, comm.ywk(1), comm.xwk(1))
-            plot2(-1, 3, 0, 0, 0)
+            plot2(IWK1, 3, 0, 0, 0)
         End If
         GoTo loop1
 bad_range:
@@ -500,7 +500,7 @@ sub69:
         ipen = 3
         mcode = 2
         If comm.idito = 82 Then mcode = 0
-        For i = 1 To 30
+        For i = 1 To MDAT
             Dim j As Integer
             j = comm.data(i)
             If j = 0 Then Return

@@ -56,8 +56,6 @@ Module cogopc6
         Dim locpt As Integer
         Dim ystr As String, xstr As String
 
-        Const pi As Double = System.Math.PI
-
         ''''''''''     things collected by reading input file
         ''''''    parcel_parcelnum, parcel_projno, parcel_station, parcel_filename
         ''''    parcel_projno and parcel_station include commas
@@ -95,12 +93,12 @@ Module cogopc6
 
         ' increment the point counter for each point on the parcel record
 
-        For n = ist2 To 30
+        For n = ist2 To MDAT
 
             ''''''  skip the zero entries of the parcel record
             If comm.data(n) <> 0 Then
                 ict1 = ict1 + 1
-                If ict1 > 500 Then GoTo parcel_toomany
+                If ict1 > MAXPTS_PARCEL Then GoTo parcel_toomany
                 comm.ipt(ict1) = comm.data(n)
                 lines(ict1) = comm.lim(n)   ' lines() is the curve flag (nonzero if a circle center point)
 
@@ -172,14 +170,14 @@ parcel10:
 
         ' Numbers up to 10000 index st.iptr directly. Higher numbers are found by scanning
         ' st.ipthi from index 1, since khi starts at 0.
-        If comm.ipt(1) <= 10000 Then
+        If comm.ipt(1) <= MAXPTS Then
             kfile = st.iptr(comm.ipt(1))
         Else
             '        ''''' if point number > 10000, find the number via looping until a match
             Do
                 khi = khi + 1
                 If st.ipthi(khi) = comm.ipt(1) Then kfile = st.iptrhi(khi)
-            Loop While st.ipthi(khi) <> comm.ipt(1) And khi < 10000
+            Loop While st.ipthi(khi) <> comm.ipt(1) And khi < MAXPTS
         End If
 
         ystr = st.ystore(kfile).ToString("F2") + ","
@@ -469,7 +467,7 @@ parcel25:
         GoTo parcel_end
 
 parcel_toomany:
-        PrintLine(comm.mout, "   ** ERROR ** Too many points - " + CStr(500) + " max)")
+        PrintLine(comm.mout, "   ** ERROR ** Too many points - " + CStr(MAXPTS_PARCEL) + " max)")
         GoTo parcelerr
 
 parcel_badloop:

@@ -339,7 +339,7 @@ Module cogopcc
         ' The flag left after the last number of the previous line is read before the arrays are
         ' cleared and becomes lim(1). A trailing letter flag therefore applies to the first number
         ' of this line.
-        If comm.ndata >= 0 And comm.ndata < 30 And comm.lim(comm.ndata + 1) <> 0 Then
+        If comm.ndata >= 0 And comm.ndata < MDAT And comm.lim(comm.ndata + 1) <> 0 Then
             lim1 = comm.lim(comm.ndata + 1)
             comm.delimiterflag = 1
         Else
@@ -351,7 +351,7 @@ Module cogopcc
         comm.ndata = 0
 
         ' set all limit values to zero
-        For id1 = 1 To 30
+        For id1 = 1 To MDAT
             comm.data(id1) = 0 : comm.lim(id1) = 0
         Next
         ' unless it is a point number listing or distance command
@@ -436,7 +436,7 @@ Module cogopcc
                         ' error.
                         If (idirec) <> 0 Then errnum = 805
                         idirec = 1
-                        If comm.ndata >= 30 Then
+                        If comm.ndata >= MDAT Then
                             errnum = 802
                         Else
                             comm.ndata += 1
@@ -480,7 +480,7 @@ do22:
                     If isign = -1 Then iequal = -iequal
 
                     comm.delimiterflag = 1
-                    If comm.ndata >= 30 Then
+                    If comm.ndata >= MDAT Then
                         errnum = 802
                     Else
                         comm.lim(comm.ndata + 1) = iequal
@@ -533,7 +533,7 @@ do30:
         ' ndata is raised before the bound test. Past 30 it is reset to 0, so the line counts as
         ' holding no numbers.
         comm.ndata += 1
-        If comm.ndata > 30 Then
+        If comm.ndata > MDAT Then
             errnum = 802
             comm.ierrsw = 1
             comm.ndata = 0 ' Safest value
@@ -735,7 +735,7 @@ do30:
                 comm.ywk(-ipoint) = yvalue
                 comm.xwk(-ipoint) = xvalue
             Else
-                If ipoint <= 10000 Then
+                If ipoint <= MAXPTS Then
                     iwh = st.iptr(ipoint)
                 Else
                     iwh = igethi(ipoint)
@@ -757,11 +757,11 @@ do30:
                     ' A 0 in iptr or iptrhi means "not stored", so nextst is raised before use and
                     ' the first slot is 1. When the pool is full, the point is not stored.
                     st.nextst += 1
-                    If st.nextst > 10000 Then
+                    If st.nextst > MAXPTS Then
                         PrintLine(comm.mout, " ** ERROR *** Too many points (more than 10000)")
                         Return
                     End If
-                    If ipoint <= 10000 Then
+                    If ipoint <= MAXPTS Then
                         st.iptr(ipoint) = st.nextst
                     Else
                         puthi(ipoint, st.nextst)
@@ -791,19 +791,19 @@ do30:
             xvalue = comm.xwk(-ipoint)
         Else
 
-            If ipoint <= 10000 Then
+            If ipoint <= MAXPTS Then
                 iwh = st.iptr(ipoint)
             Else
                 iwh = igethi(ipoint)
             End If
 
             If iwh = 0 Then
-                ' While idito is 8, an undefined point returns -99999999999999 in both coordinates
+                ' While idito is 8, an undefined point returns UNINIT in both coordinates
                 ' with no error; dump uses this to skip gaps. Otherwise the outputs are left
                 ' unchanged and ierrsw is set.
                 If comm.idito = 8 Then
-                    yvalue = -99999999999999
-                    xvalue = -99999999999999
+                    yvalue = UNINIT
+                    xvalue = UNINIT
                 Else
                     PrintLine(comm.mout, "   ** ERROR **   Undefined point: " & CStr(ipoint))
                     comm.ierrsw = 1
@@ -825,7 +825,7 @@ do30:
     End Function
 
     Public Sub puthi(ByVal ipoint As Integer, ByVal nstor As Integer)
-        If st.numhi >= 10000 Then
+        If st.numhi >= MAXPTS Then
             PrintLine(comm.mout, " ** ERROR *** Too many points with number > 10000")
             Return
         End If
@@ -842,7 +842,7 @@ do30:
         ' Resetting iptr, numhi and nextst makes every stored point unreachable. The coordinate
         ' arrays keep their values until their slots are reused.
         st.numhi = 0
-        For i As Integer = 1 To 10000
+        For i As Integer = 1 To MAXPTS
             st.iptr(i) = 0
         Next i
         ' Curve number 3 only has to pass corec's range check; call 3 clears all 50 curves.
@@ -900,7 +900,7 @@ do30:
                     comc.npt = cv.npt2(jcurv)
                     comc.nc = cv.nc2(jcurv)
                     comc.npi = cv.npi2(jcurv)
-                    If (comc.npc = -999) And (comm.idito <> 8) Then
+                    If (comc.npc = NOINIT) And (comm.idito <> 8) Then
                         PrintLine(comm.mout, "   ** ERROR **   Undefined curve: " & CStr(jcurv))
                         comm.ierrsw = 1
                     End If
@@ -908,9 +908,9 @@ do30:
                 Case 3
                     'Clear arrays that store curve data
                     For i As Integer = 1 To 50
-                        ' npc2 = -999 marks an empty curve. Recalling one reports an error except
+                        ' npc2 = NOINIT marks an empty curve. Recalling one reports an error except
                         ' while idito is 8.
-                        cv.npc2(i) = -999
+                        cv.npc2(i) = NOINIT
                     Next i
             End Select
         End If
@@ -983,10 +983,10 @@ do30:
             End If
             ' Numbers up to 10000 are scanned one by one, and gaps return the recall sentinel and
             ' are skipped.
-            If (i4 <= 10000) Then imid2 = i4 Else imid2 = 10000
+            If (i4 <= MAXPTS) Then imid2 = i4 Else imid2 = MAXPTS
             For i1 = i3 To imid2
                 recall(i1, s4, s5)
-                If (s4 = -99999999999999) Then Continue For
+                If (s4 = UNINIT) Then Continue For
                 If (Abs(s4) < 0.0000000000005) Then s4 = 0
                 If (Abs(s5) < 0.0000000000005) Then s5 = 0
                 PrintLine(comm.mout, ifmt(i1, 7) & xfmt(s4, 23, 12) & xfmt(s5, 23, 12))
@@ -996,7 +996,7 @@ do30:
             Next i1
             ' Higher numbers come from the ipthi list, which is sorted first so they print in
             ' order. They are listed only when the range reaches above 10000.
-            If (i4 > 10000) AndAlso (st.numhi > 0) Then
+            If (i4 > MAXPTS) AndAlso (st.numhi > 0) Then
                 ' Print points numbered above 10000 in sorted order
                 sorthipts()
                 For ibotp = 1 To st.numhi
@@ -1026,7 +1026,7 @@ do30:
             comc.ncurv = i6
             recalc(comc.ncurv)
             ' Empty curves are skipped; recalc stays silent while idito is 8.
-            If (comc.npc = -999) Then Continue For
+            If (comc.npc = NOINIT) Then Continue For
             PrintLine(comm.mout, "                         NCURV = " & ifmt(comc.ncurv, 5))
             PrintLine(comm.mout, "                         NPC   = " & ifmt(comc.npc, 5))
             PrintLine(comm.mout, "                         NPT   = " & ifmt(comc.npt, 5))
@@ -1238,8 +1238,8 @@ badcmd:
     ''' </summary>
     Public Class st
         Public Shared numhi, nextst As Integer
-        Public Shared ipthi(10000), iptrhi(10000), iptr(10000) As Integer
-        Public Shared ystore(10000), xstore(10000) As Double
+        Public Shared ipthi(MAXPTS), iptrhi(MAXPTS), iptr(MAXPTS) As Integer
+        Public Shared ystore(MAXPTS), xstore(MAXPTS) As Double
     End Class
 
     ''' <summary>

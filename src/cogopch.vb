@@ -275,10 +275,10 @@ Module cogopch
         Dim work As String
 
         ' The centre lies r back from the start point along angle ast.
-        xctr = xs - r * Math.Cos(ast * 0.017453292519943295)   ' pi/180 (radians per degree)
-        yctr = ys - r * Math.Sin(ast * 0.017453292519943295)
+        xctr = xs - r * Math.Cos(ast * DEG2RAD)
+        yctr = ys - r * Math.Sin(ast * DEG2RAD)
 
-        plot(xs, ys, 3)    'rev 11/10/00 was -3  'rev 11/10/00 was -3
+        plot(xs, ys, 3)    'rev 11/10/00 was -3
         buff(" PD", IASIS)  'pen down to draw the arc
 
         ixx = iunits(xctr)
@@ -291,8 +291,8 @@ Module cogopch
 
         ' The pen is left at the arc end, so the tracked position is set there and re-sent as an
         ' absolute move.
-        xcurr = xctr + r * Math.Cos((ast + delta) * 0.017453292519943295)
-        ycurr = yctr + r * Math.Sin((ast + delta) * 0.017453292519943295)
+        xcurr = xctr + r * Math.Cos((ast + delta) * DEG2RAD)
+        ycurr = yctr + r * Math.Sin((ast + delta) * DEG2RAD)
 
         lascmd = 0
         plot(xcurr, ycurr, 3)
@@ -305,8 +305,8 @@ Module cogopch
         Dim ixx, iyy As Integer
         Dim work As String
 
-        xstart = xc + r * Math.Cos(ast * 0.017453292519943295)   ' pi/180 (radians per degree)
-        ystart = yc + r * Math.Sin(ast * 0.017453292519943295)
+        xstart = xc + r * Math.Cos(ast * DEG2RAD)
+        ystart = yc + r * Math.Sin(ast * DEG2RAD)
         plot(xstart, ystart, 3)
 
         buff(" PD", IASIS)  'pen down to draw the arc
@@ -320,8 +320,8 @@ Module cogopch
             xfmt(delta, 6, 1) + " PU"
         buff(work, IASIS)
 
-        xcurr = xc + r * Math.Cos((ast + delta) * 0.017453292519943295)
-        ycurr = yc + r * Math.Sin((ast + delta) * 0.017453292519943295)
+        xcurr = xc + r * Math.Cos((ast + delta) * DEG2RAD)
+        ycurr = yc + r * Math.Sin((ast + delta) * DEG2RAD)
 
         lascmd = 0
         plot(xcurr, ycurr, 3)

@@ -1,7 +1,4 @@
 Module cogocomm
-    ''' <summary>
-    ''' Declared but not read anywhere in these files.
-    ''' </summary>
     Public Const IWHEN As Integer = 20111011
     Public Const MDAT As Integer = 30
     Public Const MAXPTS As Integer = 10000
