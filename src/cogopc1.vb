@@ -74,7 +74,7 @@ Module cogopc1
 
         Dim ipsav As Integer = Comm.data(1)
         ip = Comm.data(2)
-        Dim az As Double = Convert(Comm.data(3))   'radius
+        Dim radius As Double = Convert(Comm.data(3))
         iq = Comm.data(4)
         Dim dist As Double
 
@@ -113,7 +113,7 @@ Module cogopc1
             Case 25  'Arc meeting a second circle of radius intang about iq:
                 imin = Comm.data(6)
                 Dim intang As Double = Convert(Comm.data(5))
-                If az = 0 Or intang = 0 Then
+                If radius = 0 Or intang = 0 Then
                     GoTo lblError
                 End If
                 '1.  Find distance from the center (ip) to iq.
@@ -125,7 +125,7 @@ Module cogopc1
 
                 '2.  Check that the two circles intersect.
 
-                Dim drdtot As Double = az + intang
+                Dim drdtot As Double = radius + intang
 
                 ' Circles within 1e-8 of touching are treated as touching, so rounding cannot
                 ' reject a tangent case. The half-chord then comes out zero.
@@ -137,12 +137,12 @@ Module cogopc1
                 If dist2 > drdtot Then GoTo lblError
 
                 Dim drdmax As Double, drdmin As Double
-                If az >= intang Then
-                    drdmax = az
+                If radius >= intang Then
+                    drdmax = radius
                     drdmin = intang
                 Else
                     drdmax = intang
-                    drdmin = az
+                    drdmin = radius
                 End If
                 ' The same snapping is applied to internal tangency, before the containment test.
                 If dist2 + drdmin < drdmax And drdmax - dist2 - drdmin < 0.00000001 Then
@@ -157,9 +157,9 @@ Module cogopc1
                 ' intersection point. Scaling it by the radius gives the distance from ip along
                 ' ip→iq to the common chord. Example: radius 5, intang 5, centres 6 apart give arg
                 ' 0.6, dist1 3, and half-chord dist3 4.
-                arg = (dist2 * dist2 + az * az - intang * intang) _
-                    / (2 * az * dist2)
-                dist1 = az * arg
+                arg = (dist2 * dist2 + radius * radius - intang * intang) _
+                    / (2 * radius * dist2)
+                dist1 = radius * arg
                 GoTo lblSkip
 
         End Select
@@ -178,12 +178,12 @@ Module cogopc1
         ' dist1 is the signed perpendicular distance from the centre ip to the line through iq
         ' along az1. A value beyond the radius means the line misses the arc.
         dist1 = dist0 * Math.Sin(az2)
-        If Math.Abs(dist1) > az Then GoTo lblError
+        If Math.Abs(dist1) > radius Then GoTo lblError
         az2 = az1 - pi / 2
         '            dist1  = the leg from ip perpendicular to the line.
 
 lblSkip:
-        Dim dist3 As Double = Math.Sqrt(az * az - dist1 * dist1)
+        Dim dist3 As Double = Math.Sqrt(radius * radius - dist1 * dist1)
         '1.  Find the foot of the perpendicular, iva
         Dim iva As Integer = IWK2
         findpt(ip, iva, dist1, az2)
@@ -303,9 +303,8 @@ lblarea3:
             ' (0,10), (10,10), (10,0) give terms 0+100+100+0, halved to 100. The sign follows the
             ' traversal direction, so only the absolute value is reported.
             Comm.area = Comm.area + 0.5 * xpB * (ypC - ypA)
-            ' Empty branch: once the closing term is added, control falls through to the totals.
-            If iarean = 0 Then
-            Else
+            ' Once the closing term is added, control falls through to the totals.
+            If iarean <> 0 Then
                 ipA = ipB
                 ipB = ipC
                 ypA = ypB
@@ -344,10 +343,10 @@ lblarea3:
 
     End Sub
     Sub inter()
-        Dim dudif As Double, ip1 As Integer, ip2 As Integer, ip3 As Integer, ip4 As Integer, ip5 As Integer, irot As Integer, itp6 As Integer
-        Dim t7 As Double, w As Double
-        Dim az1 As Double, u1 As Double, u2 As Double, u3 As Double
-        Dim az2 As Double, r2 As Double, u7 As Double, u8 As Double, u9 As Double
+        Dim dudif As Double, ip1 As Integer, ip2 As Integer, ip3 As Integer, ip4 As Integer, ip5 As Integer, irot As Integer, irot2 As Integer
+        Dim tol As Double, w As Double
+        Dim az1 As Double, az2 As Double
+        Dim deg1 As Double, min1 As Double, sec1 As Double, deg2 As Double, min2 As Double, sec2 As Double
         Select Case Comm.idito
             Case 19    'Intersection (brgs, pts)
                 ip5 = Comm.data(1)
@@ -355,50 +354,50 @@ lblarea3:
                 ip2 = Comm.data(3)
                 ip3 = Comm.data(4)
                 ip4 = Comm.data(5)
-                t7 = Convert(Comm.data(6))
+                tol = Convert(Comm.data(6))
 
-                distaz(ip1, ip2, w, u1)
-                distaz(ip3, ip4, w, u2)
+                distaz(ip1, ip2, w, az1)
+                distaz(ip3, ip4, w, az2)
                 If Comm.ierrsw <> 0 Then
                     Exit Sub
                 End If
             Case 20    'Intersection (2 pts & 2 brgs)
                 ip5 = Comm.data(1)
                 ip1 = Comm.data(2)
-                u7 = Comm.data(3)
-                u8 = Comm.data(4)
-                u9 = Comm.data(5)
+                deg1 = Comm.data(3)
+                min1 = Comm.data(4)
+                sec1 = Comm.data(5)
                 ip3 = Comm.data(6)
-                r2 = Comm.data(7)
-                az2 = Comm.data(8)
-                u3 = Comm.data(9)
-                t7 = Convert(Comm.data(10))
+                deg2 = Comm.data(7)
+                min2 = Comm.data(8)
+                sec2 = Comm.data(9)
+                tol = Convert(Comm.data(10))
                 If Comm.south = 1 Then
-                    u7 = dmod(u7 + 180, 360)
-                    r2 = dmod(r2 + 180, 360)
+                    deg1 = dmod(deg1 + 180, 360)
+                    deg2 = dmod(deg2 + 180, 360)
                 End If
             Case 21    'Intersection (pt & brg, pt & brg)
                 ip5 = Comm.data(1)
                 ip1 = Comm.data(2)
                 irot = Comm.data(3)
-                u7 = Comm.data(4)
-                u8 = Comm.data(5)
-                u9 = Comm.data(6)
+                deg1 = Comm.data(4)
+                min1 = Comm.data(5)
+                sec1 = Comm.data(6)
                 ip3 = Comm.data(7)
-                itp6 = Comm.data(8)
-                r2 = Comm.data(9)
-                az2 = Comm.data(10)
-                u3 = Comm.data(11)
-                t7 = Convert(Comm.data(12))
+                irot2 = Comm.data(8)
+                deg2 = Comm.data(9)
+                min2 = Comm.data(10)
+                sec2 = Comm.data(11)
+                tol = Convert(Comm.data(12))
         End Select
         If Comm.idito <> 19 Then
-            radian(u7, u8, u9, u1)
-            radian(r2, az2, u3, u2)
+            radian(deg1, min1, sec1, az1)
+            radian(deg2, min2, sec2, az2)
             If Comm.idito = 21 Then
-                brtoaz(irot, u1)
+                brtoaz(irot, az1)
             End If
             If Comm.idito = 21 Then
-                brtoaz(itp6, u2)
+                brtoaz(irot2, az2)
             End If
             If Comm.ierrsw <> 0 Then
                 Exit Sub
@@ -407,16 +406,16 @@ lblarea3:
             ' The 10-unit length only fixes a second point on each line. Scratch numbers -1 and -2
             ' keep these points apart.
             ip2 = IWK1
-            findpt(ip1, ip2, 10.0#, u1)
+            findpt(ip1, ip2, 10.0#, az1)
             ip4 = IWK2
-            findpt(ip3, ip4, 10.0#, u2)
+            findpt(ip3, ip4, 10.0#, az2)
             If Comm.ierrsw <> 0 Then
                 Exit Sub
             End If
         End If
 
         '    ----------INTERSECTION COMMANDS----------
-        dudif = Math.Abs(u1 - u2)
+        dudif = Math.Abs(az1 - az2)
         If dudif > pi Then
             dudif = dudif - pi
         End If
@@ -430,12 +429,12 @@ lblarea3:
         End If
         ' A zero tolerance becomes about one degree in radians. Falling below the tolerance only
         ' warns, and the intersection is still computed.
-        If t7 = 0 Then
-            t7 = 0.01745
+        If tol = 0 Then
+            tol = 0.01745
         End If
-        If dudif < t7 Then
+        If dudif < tol Then
             PrintLine(Comm.mout, "   Warning...Angle less than tol")
-            PrintLine(Comm.mout, "   Intersection angle=" + xfmt(dudif, 8, 5) + "  tol=" + xfmt(t7, 8, 5) + " radians")
+            PrintLine(Comm.mout, "   Intersection angle=" + xfmt(dudif, 8, 5) + "  tol=" + xfmt(tol, 8, 5) + " radians")
         End If
         isect(ip1, ip2, ip3, ip4, ip5)
 
@@ -486,34 +485,33 @@ lblarea3:
         '          LOCAT[BC]B
         '------------------------------------------------------------------
 
-        Dim va As Integer, vd As Integer, ip4 As Integer, ip5 As Integer
-        Dim d2 As Double, d4 As Double, dist As Double, y As Double, z As Double, t7 As Double
+        Dim va As Integer, vd As Integer, jquad As Integer, ip5 As Integer
+        Dim d2 As Double, d4 As Double, az As Double, y As Double, z As Double, dist As Double
         Dim w As Double, x As Double
 
-        ' In this routine dist carries the direction passed to findpt, and t7 carries the length.
         If Comm.idito = 11 Then
             va = Comm.data(1)
             vd = Comm.data(2)
-            t7 = Convert(Comm.data(3))
+            dist = Convert(Comm.data(3))
             y = Comm.data(4)
             If Comm.south = 1 Then
                 y = dmod(y + 180, 360)
             End If
             z = Comm.data(5)
             w = Comm.data(6)
-            radian(y, z, w, dist)
+            radian(y, z, w, az)
         End If
 
         If Comm.idito = 12 Then
             va = Comm.data(1)
             vd = Comm.data(2)
-            t7 = Convert(Comm.data(3))
-            ip4 = Comm.data(4)
+            dist = Convert(Comm.data(3))
+            jquad = Comm.data(4)
             y = Comm.data(5)
             z = Comm.data(6)
             w = Comm.data(7)
-            radian(y, z, w, dist)
-            brtoaz(ip4, dist)
+            radian(y, z, w, az)
+            brtoaz(jquad, az)
         End If
 
         If Comm.idito = 13 Then
@@ -524,11 +522,11 @@ lblarea3:
         End If
 
         ' Here the direction is that of va→ip5 plus the given angle, plus pi for code 14. The
-        ' distance from distaz is discarded, and t7 is replaced by the input length.
+        ' distance from distaz is discarded, and dist is replaced by the input length.
         If Comm.idito = 13 Or Comm.idito = 14 Then
             va = Comm.data(2)
             ip5 = Comm.data(1)
-            distaz(va, ip5, t7, d2)
+            distaz(va, ip5, dist, d2)
             If Comm.ierrsw <> 0 Then
                 Exit Sub
             End If
@@ -536,24 +534,24 @@ lblarea3:
             z = Comm.data(6)
             w = Comm.data(7)
             radian(y, z, w, d4)
-            dist = d4 + d2 + x
+            az = d4 + d2 + x
             vd = Comm.data(3)
-            t7 = Convert(Comm.data(4))
+            dist = Convert(Comm.data(4))
         End If
 
         If Comm.idito = 15 Then
             va = Comm.data(1)
             ip5 = Comm.data(2)
-            distaz(va, ip5, t7, dist)
+            distaz(va, ip5, dist, az)
             If Comm.ierrsw <> 0 Then
                 Exit Sub
             End If
             vd = Comm.data(3)
-            t7 = Convert(Comm.data(4))
+            dist = Convert(Comm.data(4))
         End If
 
 
-        findpt(va, vd, t7, dist)
+        findpt(va, vd, dist, az)
 
         If Comm.ierrsw <> 0 Then
             Exit Sub

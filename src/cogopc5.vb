@@ -341,7 +341,7 @@ sub40:
     Public Sub pl2()
         Dim j, k, l As Integer
         Dim i, idec, iunits, lage As Integer
-        Dim ht_Renamed, fact, dist, direc, rread, scale_Renamed As Double
+        Dim fact, dist, direc, rread, pagelen As Double
         Dim sktx, skty, height, rx, ry As Double
         Dim i2, is1, ie1, i4 As Integer
         Dim szero As Double
@@ -409,11 +409,11 @@ loop1:
             irecu = ie1
             direc += Math.PI
         End If
-        scale_Renamed = dist / COM5.xscale
+        pagelen = dist / COM5.xscale
         ' Segments shorter than half a page unit get no labels. Letter height is 9% of the length,
         ' capped at STDLETTERHT; for example, a 2-unit segment gives 0.18, capped to 0.1.
-        If scale_Renamed < 0.5 Then GoTo skpgrid
-        fact = scale_Renamed * 0.09
+        If pagelen < 0.5 Then GoTo skpgrid
+        fact = pagelen * 0.09
         If fact > STDLETTERHT Then
             fact = STDLETTERHT
         End If

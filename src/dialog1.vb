@@ -11,7 +11,7 @@ Public Class Dialog1
 
         findwhat = TextBox1.Text
         Dim start As Integer
-        Dim iwhere As RichTextBoxFinds
+        Dim findoptions As RichTextBoxFinds
 
         ' If the caret still sits where the last match began, start one character later. Otherwise
         ' Find returns the same match again.
@@ -21,18 +21,18 @@ Public Class Dialog1
             start = 0
         End If
 
-        iwhere = RichTextBoxFinds.None
+        findoptions = RichTextBoxFinds.None
         If CheckBox1.Checked Then
-            iwhere = iwhere Or RichTextBoxFinds.WholeWord
+            findoptions = findoptions Or RichTextBoxFinds.WholeWord
         End If
         If CheckBox2.Checked Then
-            iwhere = iwhere Or RichTextBoxFinds.MatchCase
+            findoptions = findoptions Or RichTextBoxFinds.MatchCase
         End If
 
         If findwhat <> "" Then
             ' Find returns -1 when there is no match. That value then stops Replace from
             ' overwriting the selection.
-            whereat = COGOEDIT.Text1.Find(findwhat, COGOEDIT.Text1.SelectionStart + start, iwhere)
+            whereat = COGOEDIT.Text1.Find(findwhat, COGOEDIT.Text1.SelectionStart + start, findoptions)
             If whereat >= 0 Then
                 COGOEDIT.Text1.SelectionStart = whereat
                 COGOEDIT.Text1.SelectionLength = Len(findwhat)

@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Runtime.InteropServices
 
 Friend Module printit
     Private WithEvents my_printdocument As Printing.PrintDocument
@@ -7,7 +6,7 @@ Friend Module printit
     Dim pagefact As Double = 100  ' in hundredths of inches
     Dim numlines As Integer = 0
     Dim printpreviewdialog1 As PrintPreviewDialog
-    Dim cq As Integer
+    Dim filenum As Integer
     Public Sub print_input()
         numlines = 0
         my_printdocument = New Printing.PrintDocument()
@@ -22,7 +21,7 @@ Friend Module printit
     ''' one starts from the top.
     ''' </summary>
     Private Sub my_printdocument_beginprint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles my_printdocument.BeginPrint
-        If numlines <> 0 Then FileClose(cq)
+        If numlines <> 0 Then FileClose(filenum)
         numlines = 0
     End Sub
 
@@ -38,22 +37,22 @@ Friend Module printit
         Dim ndone As Integer = 0
 
         If numlines = 0 Then
-            cq = FreeFile()
-            FileOpen(cq, COGOWIN.TempFileName, OpenMode.Input, OpenAccess.Read)
+            filenum = FreeFile()
+            FileOpen(filenum, COGOWIN.TempFileName, OpenMode.Input, OpenAccess.Read)
         End If
 
         ' Stops at 50 lines per page or at end of file, whichever comes first.
-        Do While Not EOF(cq) And ndone < 50
+        Do While Not EOF(filenum) And ndone < 50
             numlines = numlines + 1
             ndone = ndone + 1
-            stext = LineInput(cq)
+            stext = LineInput(filenum)
 
             e.Graphics.DrawString(stext, myfont, Brushes.Black, indent, nexty)
             nexty = nexty + myfont.GetHeight
         Loop
 
-        If EOF(cq) Then
-            FileClose(cq)
+        If EOF(filenum) Then
+            FileClose(filenum)
             e.HasMorePages = False
             ' Reset so a later print from the preview reopens the file from its start.
             numlines = 0
