@@ -43,8 +43,6 @@ Module cogopc3
         Dim ncs As Integer
         Dim nc1 As Integer
         Dim nsc As Integer
-        Dim ip1 As Integer
-        Dim kb As Integer
         Dim rs As Double
         Dim as1 As Double
         Dim as2 As Double
@@ -125,9 +123,7 @@ Module cogopc3
             tan2 = temp
         End If
 
-        ip1 = nc1
-        kb = ncs
-        distaz(ip1, kb, dist, azb)
+        distaz(nc1, ncs, dist, azb)
         If comm.ierrsw <> 0 Then Exit Sub
 
         recall(ncs, xr, yr)
@@ -238,8 +234,7 @@ Module cogopc3
         store(namec, xp, yp)
         If comm.ierrsw <> 0 Then Exit Sub
 
-        ntemp = namec
-        printp(ntemp)
+        printp(namec)
         If comm.ierrsw <> 0 Then Exit Sub
 
         azimuth = COMS.azlt + tht0
@@ -435,12 +430,11 @@ Module cogopc3
             GoTo 600
         End If
         dint = temp
-600:    narc = namec
-        printp(narc)
+600:    printp(namec)
 
         If comm.ierrsw <> 0 Then Exit Sub
 
-        PrintLine(comm.mout, "   Arc from pt. " & ifmt(COMS.nts, 5) & " to pt." & ifmt(narc, 6) & " =" & xfmt(dint, 14, 4))
+        PrintLine(comm.mout, "   Arc from pt. " & ifmt(COMS.nts, 5) & " to pt." & ifmt(namec, 6) & " =" & xfmt(dint, 14, 4))
         Exit Sub
 400:    PrintLine(comm.mout, "   ** ERROR ** No intersection")
         comm.ierrsw = 1
@@ -842,9 +836,8 @@ Module cogopc3
 700:    store(namec, xsav, ysav)
 
         If comm.ierrsw <> 0 Then Exit Sub
-800:    kk = namec
-        printp(kk)
-        PrintLine(comm.mout, "   Arc from pt. " & ifmt(COMS.nts, 5) & " to pt. " & ifmt(kk, 5) & " =" & xfmt(dtest, 14, 4))
+800:    printp(namec)
+        PrintLine(comm.mout, "   Arc from pt. " & ifmt(COMS.nts, 5) & " to pt. " & ifmt(namec, 5) & " =" & xfmt(dtest, 14, 4))
         Exit Sub
 900:    ntemp = npi
         kk = np3
@@ -1014,8 +1007,6 @@ Module cogopc3
         Dim dc As Double
         Dim delt As Double
         Dim temp As Double
-        Dim ip1 As Integer
-        Dim kb As Integer
         Dim azz As Double
         Dim az2r As Double
         Dim x2 As Double
@@ -1034,9 +1025,7 @@ Module cogopc3
         dc = comm.data(7)
         COMS.sgnsp = comm.data(8)
 
-        ip1 = COMS.nts
-        kb = COMS.nsc
-        distaz(ip1, kb, azz, az2r)
+        distaz(COMS.nts, COMS.nsc, azz, az2r)
 
         If comm.ierrsw <> 0 Then Exit Sub
 
@@ -1051,11 +1040,9 @@ Module cogopc3
 
         az2r = delt + Math.PI / 2.0
         azz = x2
-        kb = IWK1
-        ip1 = COMS.nts
         ' Slot -1 is the chord end set out at delt + pi/2 from the TS. Its absolute coordinate
         ' differences from the TS are the offsets along and across the tangent.
-        findpt(ip1, kb, azz, az2r)
+        findpt(COMS.nts, IWK1, azz, az2r)
 
         recall(COMS.nts, y2, x2)
 
@@ -1273,8 +1260,7 @@ Module cogopc3
 
         GoTo 600
 
-750:    kb = namec
-        printp(kb)
+750:    printp(namec)
         ntemp = namec
         kb = npi
         distaz(ntemp, kb, x1, az2)
@@ -1436,8 +1422,7 @@ Module cogopc3
 
         If comm.ierrsw <> 0 Then Exit Sub
 
-        ip2 = ncs
-        printp(ip2)
+        printp(ncs)
         PrintLine(comm.mout, "   Dist from " & ifmt(COMS.nts, 5) & " to intersection point is" & xfmt(r1, 14, 4))
 
         PrintLine(comm.mout, "   Dist from " & ifmt(nts, 5) & " to intersection point is" & xfmt(s0, 14, 4))

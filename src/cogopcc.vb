@@ -393,8 +393,7 @@ Module cogopcc
         While (lstart <= lenstr) And (errnum = 0)
             s = Mid(comm.inrec, lstart, 1)
 
-            Dim sx As String = s
-            Select Case sx
+            Select Case s
                 ' A slash ends the data, and the rest of the line is skipped.
                 Case "/"
                     lstart = lenstr + 1
@@ -428,8 +427,8 @@ Module cogopcc
                     ' That minus instead negates the letter flag below, as in "-D".
                     If ngdata > Abs(isign) Then donum(snumr1, ngdata, isign, errnum)
                     dirflag = 0
-                    If sx <> "N" AndAlso sx <> "S" Then
-                        If sx = "E" OrElse sx = "W" Then GoTo do23
+                    If s <> "N" AndAlso s <> "S" Then
+                        If s = "E" OrElse s = "W" Then GoTo do23
                         GoTo do22
                     Else ' We have a bearing
                         ' A second N or S before the E or W that closes the first is a bearing
@@ -441,7 +440,7 @@ Module cogopcc
                         Else
                             comm.ndata += 1
                         End If
-                        If sx = "N" Then
+                        If s = "N" Then
                             comm.data(comm.ndata) = 1.0
                         Else
                             comm.data(comm.ndata) = 2.0
@@ -459,7 +458,7 @@ do23:
                         If (cx <> 1.0) And (cx <> 2.0) Then
                             errnum = 805
                         Else
-                            If sx = "W" Then
+                            If s = "W" Then
                                 comm.data(comm.ndata - 3) = 5 - cx
                             End If
                         End If
