@@ -1,11 +1,11 @@
 ''' <summary>
-''' One short test for each batch job of shared/JOBS.md: a .in job run as a user runs it, the
-''' report or the file it writes read back.
+''' One short test for each batch job: a .in job run as a user runs it, the report or the file it
+''' writes read back.
 ''' </summary>
 Public Class BatchJobTests
 
     <Fact>
-    Sub Job01_RunsAJobWithHeadingEchoCommentsErrorsAndDecimals()
+    Sub RunsAJobWithHeadingEchoCommentsErrorsAndDecimals()
         Dim r As String = Job.Run("* first job|XYZ 1|STR 1 0 0|STR 2 3 4|DEC 2|IAZ 1 2|EOJ|DIS 1 2|EOR|DIS 3 4")
         Assert.Contains(" COGOWIN4 20111011  Sample State Highway Agency", r)
         Assert.Contains(" * first job", r)
@@ -17,7 +17,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job02_StoresListsAndDumpsPointsThatReadBack()
+    Sub StoresListsAndDumpsPointsThatReadBack()
         Dim r As String = Job.Run("STR 1 1000 2000|2 1100 2100|RED 2 3|DMP 1 3 1|EOJ")
         Assert.Contains("      3           1100.0000           2100.0000", r)
         Dim dmp As String = Job.Side("job.dmp")
@@ -29,7 +29,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job03_MeasuresDistanceAzimuthBearingAndAngle()
+    Sub MeasuresDistanceAzimuthBearingAndAngle()
         Dim r As String = Job.Run("STR 1 0 0|2 0 100|3 100 0|DIS 1 2|IAZ 1 2|IBR 2 3|ANG 2 1 3|EOJ")
         Assert.Contains("   From pt.     1 to pt.     2   Dist=      100.0000", r)
         Assert.Contains("    az=  90-  0-  0.00", r)
@@ -38,7 +38,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job04_LocatesPointsWithSouthAzimuthsTurned()
+    Sub LocatesPointsWithSouthAzimuthsTurned()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|LAZ 1 10 50 45 0 0|LBR 1 11 50 2 45 0 0|" &
                                   "LAN 2 1 12 50 90 0 0|LDF 2 1 13 50 90 0 0|LLN 1 10 14 100|SOU|LAZ 1 15 50 180 0 0|NOR|LAZ 1 16 50 180 0 0|EOJ")
         Assert.Contains("     10           1035.3553           1035.3553", r)
@@ -51,7 +51,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job05_ParallelsAndIntersectsLinesAndTangents()
+    Sub ParallelsAndIntersectsLinesAndTangents()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|4 1100 1000|5 1050 1050|PLN 1 2 10 13 14|PIN 15 1 3 2 4|" &
                                   "AIN 16 1 45 0 0 2 0 0 0|BIN 17 1 N 45 0 0 E 2 N 0 0 0 W|TAN 24 5 50 25 3 20 1 1|EOJ")
         Assert.Contains("     14            990.0000           1100.0000", r)
@@ -62,7 +62,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job06_IntersectsArcsAndLocatesArcPointsAndCentres()
+    Sub IntersectsArcsAndLocatesArcPointsAndCentres()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|5 1050 1050|ALP 20 5 50 1 2 2|ALA 21 5 50 1 90 0 0 1|" &
                                   "AA 23 5 50 2 100 3|ARC 30 5 20 78.5398|CEN 31 1 2 -50|EOJ")
         Assert.Contains("     20           1000.0000           1050.0000", r)
@@ -74,7 +74,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job07_KeepsCurrentAndTotalArea()
+    Sub KeepsCurrentAndTotalArea()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|ARB 1 2 3 1|SPL 1 2 50 1|AST 1000|MUA 3|TOA|TOA|EOJ")
         Assert.Contains("     3     1        141.4214  S 45- 0- 0.00 W        1000.0000        1000.0000", r)
         Assert.Contains("   Area=       8926.9908 sq.ft.        0.204936 acres", r)
@@ -84,7 +84,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job08_ComputesASimpleCurveAndATangentOffset()
+    Sub ComputesASimpleCurveAndATangentOffset()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1100 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|TOF 1 6 50|EOJ")
         Assert.Contains("   Tangent T=      100.0000  L=      157.0796", r)
         Assert.Contains("      4           1200.0000           1100.0000    npt ", r)
@@ -93,7 +93,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job09_StationsAnAlignmentOfTwoCurves()
+    Sub StationsAnAlignmentOfTwoCurves()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1100 1000|SC 1 1 2 3 4 57.29577951308232 90 0 0 1 5 10+00|STR 11 1200 1300|" &
                                   "SC 2 4 11 12 13 57.29577951308232 90 0 0 -1 14|ALN 1 2|CPA 20 14+00|COF 21 10+78.54 10|" &
                                   "STR 30 1150 1150|SFC 30 31|OFA 5 40|ES 100 50|EOJ")
@@ -106,7 +106,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job10_DividesLinesArcsAndAreas()
+    Sub DividesLinesArcsAndAreas()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|4 1100 1000|5 1050 1100|DLE 1 2 4 10|DAE 2 5 3 2 20|DA 30 7500 2 3 4 1 2|EOJ")
         Assert.Contains("     12           1000.0000           1075.0000", r)
         Assert.Contains("   Part length=       25.0000", r)
@@ -116,7 +116,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job11_AdjustsATraverseByTheCompassRule()
+    Sub AdjustsATraverseByTheCompassRule()
         Dim r As String = Job.Run("STR 1 1000 1000|AAS 1 1|2 100 90 0 0|3 100 0 0 0|4 100 270 0 0|1 100.1 180 0 0|EOJ")
         Assert.Contains("   Misclosure dist=        0.1000  az= 180-  0-  0.00  length=      400.1000", r)
         Assert.Contains("   Precision 1:4001", r)
@@ -124,7 +124,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job12_GivesProfileElevations()
+    Sub GivesProfileElevations()
         Dim r As String = Job.Run("STR 1 0 0|2 0 100|VS 1 10+00 100 2 -2 400|VE 1 9+00|OE 1 10+00 12 -2|CD 1|SL 1 2 100 105|EOJ")
         Assert.Contains("   BVC sta=    8+00.00  elev=     96.0000", r)
         Assert.Contains("   Sta     9+00.00  elev=     97.5000  grade=   1.0000%", r)
@@ -134,7 +134,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job13_FitsSpiralCurveSpiralThroughSC()
+    Sub FitsSpiralCurveSpiralThroughSC()
         Dim r As String = Job.Run("STR 1 0 0|2 1000 0|S/S 1 1 2 3 4 200 4 1|COP 5 100|FA 100 1 2 4 200 200 40 0 0 1|IAZ 2 107|EOJ")
         Assert.Contains("      4           1199.9025              4.6526    nsc ", r)
         Assert.Contains("      5           1099.9970              0.5818", r)
@@ -148,7 +148,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job14_DescribesLotsAndParcels()
+    Sub DescribesLotsAndParcels()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|4 1100 1000|5 1050 1100|LOT 1 2 P 5 3 4 1|" &
                                   "PARCEL 12 100 3+50|John Smith|Section 1|Sheet 2|1 2 M 5 3 4 1|EOJ")
         Assert.Contains("   Arc center     5   radius=         50.0000   length=        157.0796", r)
@@ -157,7 +157,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job15_ConvertsUnits()
+    Sub ConvertsUnits()
         Dim r As String = Job.Run("E2M|STR 1 1000 1000|LAZ 1 2 100 90 0 0|STR 4 0 0|5 0 100|6 100 0|AR 4 5 6 4|M2E|STR 3 304.8 304.8|EOJ")
         Assert.Contains("      2            304.8006            335.2807", r)
         Assert.Contains("      3            999.9980            999.9980", r)
@@ -166,21 +166,21 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job16_EjectsAndSkipsLines()
+    Sub EjectsAndSkipsLines()
         Dim r As String = Job.Run("EJT|CR 3|EOJ")
         Assert.Contains(" EJT" & vbCrLf & Chr(12) & vbCrLf, r)
         Assert.Contains(" CR 3" & vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf, r)
     End Sub
 
     <Fact>
-    Sub Job17_WritesTheMicroStationFile()
+    Sub WritesTheMicroStationFile()
         Job.Run("* before|MIC|* survey|STR 1 10 20|LAZ 1 2 10 0 0 0|EOJ")
         Dim ucm As String = Job.Side("job.ucm")
         Assert.Equal(";* SURVEY" & vbCrLf & " KEY 'XY=,20, 20' ;LAZ 1 2 10 0 0 0" & vbCrLf & " END" & vbCrLf, ucm)
     End Sub
 
     <Fact>
-    Sub Job18_PlotsToHpgl()
+    Sub PlotsToHpgl()
         Dim r As String = Job.Run("STR 1 1000 1000|2 1000 1100|3 1100 1100|5 1050 1100|SCL 900 900 100 10 10|PLT 1 2 3|PLC 2 3 5|EOJ")
         Assert.Contains("   Plot point     3    y=    2.00 in      x=    2.00 in", r)
         Dim hpgl As String = Job.Side("cogoplt.hpgl")
@@ -189,7 +189,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job19_AutoplotRecordsAndReplays()
+    Sub AutoplotRecordsAndReplays()
         Dim r As String = Job.Run("APL 1|STR 1 1000 1000|2 1000 1100|LAZ 1 3 100 0 0 0|PLT 1 2 3|AIN 16 1 45 0 0 2 0 0 0|EOJ")
         Assert.Contains("   Plot point     2    y=    2.50 in      x=    5.00 in", r)
         Assert.Contains("PLT       1      3" & vbCrLf & "PLT 1 2 3", Job.Side("cogoauto.txt"))
@@ -201,7 +201,7 @@ Public Class BatchJobTests
     End Sub
 
     <Fact>
-    Sub Job20_AsksForMissingFilesWithDialogs()
+    Sub AsksForMissingFilesWithDialogs()
         Job.Run("EOJ")
         Dim infile As String = IO.Path.Combine(Job.Dir, "asked.in")
         Dim outfile As String = IO.Path.Combine(Job.Dir, "asked.txt")

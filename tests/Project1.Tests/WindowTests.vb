@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The editor window (jobs 21-23) through the real default-instance form. A modal box the code
+''' The editor window through the real default-instance form. A modal box the code
 ''' opens is answered by a timer on the same thread.
 ''' </summary>
 Public Class WindowTests
@@ -13,7 +13,7 @@ Public Class WindowTests
     End Function
 
     <Fact>
-    Sub Job21_EditorOpensRunsAndShowsTheReport()
+    Sub EditorOpensRunsAndShowsTheReport()
         Job.Run("EOJ")
         ' A dot in the folder's name: the report still goes beside the job.
         Dim folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(Job.Dir, "survey.v2")).FullName
@@ -36,7 +36,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Sub Job22_FindAndReplaceInTheEditor()
+    Sub FindAndReplaceInTheEditor()
         Dim f As Project1.COGOEDIT = Editor()
         f.Text1.Text = "STR 1 0 0 str STRING STR"
         Dim d As New Project1.Dialog1
@@ -70,7 +70,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Sub Job23_PrintPreviewsFiftyLinesAPage()
+    Sub PrintPreviewsFiftyLinesAPage()
         Dim f As Project1.COGOEDIT = Editor()
         f.Text1.Text = String.Join(vbLf, Enumerable.Range(1, 120).Select(Function(i) "line " & i))
         Dim pages As Integer = 0
