@@ -71,7 +71,7 @@ Module cogopc5
     Public Sub lab()
         Dim ipo, j As Integer
         Dim x, y, rht As Double
-        Dim azi, az, sta, pang, xx, yy As Double
+        Dim azi, az, deg, pang, xmin, xsec As Double
         ' Command 89 gives page coordinates directly. Command 88 places the label at a point with
         ' a direction taken from a bearing.
         If comm.idito = 89 Then
@@ -84,10 +84,10 @@ Module cogopc5
             ipo = comm.data(1)
             rht = comm.data(2)
             j = comm.data(3)
-            sta = comm.data(4)
-            xx = comm.data(5)
-            yy = comm.data(6)
-            radian(sta, xx, yy, azi)
+            deg = comm.data(4)
+            xmin = comm.data(5)
+            xsec = comm.data(6)
+            radian(deg, xmin, xsec, azi)
             brtoaz(j, azi)
             If comm.ierrsw <> 0 Then
                 Return
@@ -340,7 +340,7 @@ sub40:
     End Sub
     Public Sub pl2()
         Dim j, k, l As Integer
-        Dim i, idec, iunits, lage As Integer
+        Dim i, idec, mcode, lage As Integer
         Dim fact, dist, direc, rread, pagelen As Double
         Dim sktx, skty, height, rx, ry As Double
         Dim i2, is1, ie1, i4 As Integer
@@ -356,8 +356,8 @@ sub40:
         ' line with markers and point numbers and no labels.
         idec = i \ 1000
         i = i - idec * 1000
-        iunits = i \ 100
-        i = i - iunits * 100
+        mcode = i \ 100
+        i = i - mcode * 100
         l = i \ 10
         lage = i - l * 10
         szero = 0
@@ -383,7 +383,7 @@ sub40:
         If k < 0 Then
             ie1 = is1 + 1
         End If
-        plot2(is1, 3, iunits, 0, 0)
+        plot2(is1, 3, mcode, 0, 0)
         If comm.ierrsw <> 0 Then GoTo exit_gate
 loop1:
         i4 = 3
@@ -392,7 +392,7 @@ loop1:
         If idec <> 0 And COM5.onpageflag = 2 Then
             i4 = 2
         End If
-        plot2(ie1, i4, iunits, sktx, skty)
+        plot2(ie1, i4, mcode, sktx, skty)
         If comm.ierrsw <> 0 Then GoTo exit_gate
         If COM5.onpageflag <> 2 Then GoTo skpgrid
         distaz(is1, ie1, dist, direc)
@@ -455,7 +455,7 @@ skpgrid:
         If ie1 >= i2 Then GoTo exit_gate
         is1 += 1
         ie1 += 1
-        If idec Or iunits Then
+        If idec Or mcode Then
             recall(is1, comm.ywk(1), comm.xwk(1))
             plot2(IWK1, 3, 0, 0, 0)
         End If
@@ -544,15 +544,15 @@ sub69:
         COM5.onpageflag = 3
         comm.plotno += 1
         Dim i, i1 As Integer
-        Dim lat, long1, adirec, r As Double
+        Dim deg, xmin, adirec, xsec As Double
         COM5.refaz = Math.PI / 2
         If comm.data(6) = 0 Then GoTo sub19
         i1 = comm.data(6)
-        lat = comm.data(7)
-        long1 = comm.data(8)
-        r = comm.data(9)
-        If i1 = 1 And lat = 90 Then GoTo sub19
-        radian(lat, long1, r, COM5.refaz)
+        deg = comm.data(7)
+        xmin = comm.data(8)
+        xsec = comm.data(9)
+        If i1 = 1 And deg = 90 Then GoTo sub19
+        radian(deg, xmin, xsec, COM5.refaz)
         brtoaz(i1, COM5.refaz)
         If comm.ierrsw <> 0 Then
             Return

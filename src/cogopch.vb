@@ -42,7 +42,7 @@ Module cogopch
     Public Sub newpen(ByVal ipen As Integer)
         Dim work As String
 
-        work = " " & "SP" & CStr(ipen)
+        work = " SP" & CStr(ipen)
         buff(work, IASIS)
         lascmd = 0
 
