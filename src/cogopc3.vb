@@ -172,8 +172,7 @@ Module cogopc3
         Dim r2 As Double
         Dim r3 As Double
         Dim r4 As Double
-        Dim sintht As Double
-        Dim az1 As Double
+        Dim z1 As Double
         Dim d1 As Double
         Dim x1 As Double
         Dim y1 As Double
@@ -202,15 +201,14 @@ Module cogopc3
         r3 = ipow(tht0, 4)
         r4 = r3 / 1320.0
 
-        sintht = tht0 * tht0
-        az1 = sintht / 216.0
+        z1 = t1 / 216.0
         d1 = r3 / 9360.0
 
         narc = IWK3
         ' Point -3 holds the spiral point in local axes. distaz from the origin at -1 turns it
         ' into a chord length and direction.
         comm.ywk(3) = -arc * tht0 * (1.0 / 3.0 - r2 + r4)
-        comm.xwk(3) = arc * (1.0 - sintht * (0.1 - az1 + d1))
+        comm.xwk(3) = arc * (1.0 - t1 * (0.1 - z1 + d1))
 
         'Define spiral P.O.T. as point 1
 
@@ -266,8 +264,7 @@ Module cogopc3
         Dim r2 As Double
         Dim r3 As Double
         Dim r4 As Double
-        Dim sintht As Double
-        Dim az1 As Double
+        Dim z1 As Double
         Dim d2 As Double
         Dim x1 As Double
         Dim y1 As Double
@@ -339,13 +336,12 @@ Module cogopc3
             r3 = ipow(tht0, 4)
             r4 = r3 / 1320.0
 
-            sintht = tht0 * tht0
-            az1 = sintht / 216.0
+            z1 = t1 / 216.0
             d2 = r3 / 9360.0
 
             nlast = IWK3
             comm.ywk(3) = -temp * tht0 * (1.0 / 3.0 - r2 + r4)
-            comm.xwk(3) = temp * (1.0 - sintht * (0.1 - az1 + d2))
+            comm.xwk(3) = temp * (1.0 - t1 * (0.1 - z1 + d2))
 
             nold = IWK1
             comm.xwk(1) = 0.0
@@ -1175,13 +1171,12 @@ Module cogopc3
         r3 = ipow(bang, 4)
         r4 = r3 / 1320.0
 
-        tan1 = bang * bang
-        z1 = tan1 / 216.0
+        z1 = r1 / 216.0
         d1 = r3 / 9360.0
 
         nlast = IWK3
         comm.ywk(3) = -tdif * bang * (1.0 / 3.0 - r2 + r4)
-        comm.xwk(3) = tdif * (1.0 - tan1 * (0.1 - z1 + d1))
+        comm.xwk(3) = tdif * (1.0 - r1 * (0.1 - z1 + d1))
 
         nold = IWK1
         comm.xwk(1) = 0.0

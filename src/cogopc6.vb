@@ -49,7 +49,7 @@ Module cogopc6
         Dim mdc As Integer  ' mdc = 2 for feet, =3 for meters
 
         Dim dblarea2 As Double, arcd As Double, azchat As Double, daz As Double, aa2 As Double
-        Dim dd5 As Double, chord As Double, srad As Double, darea As Double, ss3 As Double
+        Dim dd5 As Double, halfang As Double, srad As Double, darea As Double, ss3 As Double
         Dim darec2 As Double, dblx2 As Double, sumdel As Double, arear As Double, hei As Double
         Dim darec3 As Double, yy1 As Double, xx1 As Double, rave As Double
 
@@ -289,15 +289,15 @@ parcel10:
                 ' 2853.98.
                 rave = 0.5 * (c8 + c9)
                 srad = rave * rave * deldel * 0.5
-                chord = deldel * 0.5
-                hei = rave * rave * System.Math.Sin(chord) * System.Math.Cos(chord)
+                halfang = deldel * 0.5
+                hei = rave * rave * System.Math.Sin(halfang) * System.Math.Cos(halfang)
                 darea = srad - hei
 
                 dblx2 = 999999.9999
 
                 If pi - deldel > 0.00000001 Then
 
-                    dblx2 = System.Math.Tan(chord) * rave
+                    dblx2 = System.Math.Tan(halfang) * rave
                 End If
 
                 sumdel = sumdel + iright * darea
