@@ -91,8 +91,7 @@ Module COGOWIN
             Dim jtest As Integer = 0
             While jtest = 0 And icol <= nochars
                 test = Mid(INREC, icol, 1)
-                If test <> " " Then
-                Else
+                If test = " " Then
                     icol = icol + 1
                     Continue While
                 End If
@@ -105,8 +104,7 @@ Module COGOWIN
             'loop to find end of present word
             While j = 0 And icol <= nochars
                 test = Mid(INREC, icol, 1)
-                If test <> " " Then
-                Else
+                If test = " " Then
                     j = 1
                     Continue While
                 End If
@@ -137,8 +135,7 @@ Module COGOWIN
         j = 0
         While ICOL <= NOCHARS And j = 0
             CH = Mid(INREC, ICOL, 1)
-            If CH <> " " And CH <> "," And CH <> "*" And CH <> "|" Then
-            Else
+            If CH = " " Or CH = "," Or CH = "*" Or CH = "|" Then
                 ICOL = ICOL + 1
                 Continue While
             End If
@@ -148,16 +145,12 @@ Module COGOWIN
         ' loop to find end of number
         While ICOL <= NOCHARS And j = 1
             CH = Mid(INREC, ICOL, 1)
-            If CH <> " " And CH <> "*" And CH <> "|" Then
-                If CH <> "+" Then
-
-                Else
-                    ICOL = ICOL + 1
-                    Continue While
-                End If
-
-            Else
+            If CH = " " Or CH = "*" Or CH = "|" Then
                 j = 0
+                Continue While
+            End If
+            If CH = "+" Then
+                ICOL = ICOL + 1
                 Continue While
             End If
             STR2 = STR2 & CH
