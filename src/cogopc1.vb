@@ -395,8 +395,6 @@ lblarea3:
             radian(deg2, min2, sec2, az2)
             If Comm.idito = 21 Then
                 brtoaz(irot, az1)
-            End If
-            If Comm.idito = 21 Then
                 brtoaz(irot2, az2)
             End If
             If Comm.ierrsw <> 0 Then
@@ -440,8 +438,6 @@ lblarea3:
 
         If Comm.ierrsw = 1 Then
             PrintLine(Comm.mout, "no intersection")
-        End If
-        If Comm.ierrsw = 1 Then
             Exit Sub
         End If
         printp(ip5)
@@ -684,8 +680,6 @@ lblarea3:
         End If
         If j <> 0 Then
             area = pi * qrad * qrad - area
-        End If
-        If j <> 0 Then
             arclen = (2 * pi) * qrad - arclen
         End If
         Dim areaac As Double = area / 43560

@@ -590,14 +590,10 @@ sub20:
         ' -10.5 to 10.5. There is always a 0.5 margin.
         If COM5.ht < 0 Then
             COM5.yminp = COM5.ht - 0.5
-        End If
-        If COM5.ht < 0 Then
             COM5.ymaxp = 0.5 - COM5.ht
         End If
         If COM5.wd < 0 Then
             COM5.xminp = COM5.wd - 0.5
-        End If
-        If COM5.wd < 0 Then
             COM5.xmaxp = 0.5 - COM5.wd
         End If
         Return
@@ -669,8 +665,6 @@ enddash:
         ' widen them.
         If comm.iplot <> 79 Then
             comm.plotno += 1
-        End If
-        If comm.iplot <> 79 Then
             COM5.refaz = Math.PI / 2
             COM5.yorig = 9.99E+27
             COM5.xorig = 9.99E+27
